@@ -24,7 +24,7 @@ Public NotInheritable Class DbAccess
     ''' </summary>
     ''' <param name="databaseType">DBメーカー</param>
     ''' <param name="connectionString">データベース接続文字列</param>
-    Public Sub New(ByVal databaseType As ProviderKind, ByVal connectionString As String)
+    Public Sub New(ByVal databaseType As AwDatabaseType, ByVal connectionString As String)
         ' Each factory method throws for every provider other than SQLite, so this constructor
         ' throws for them as well.
         Me.m_DbConnection = DbFactory.CreateConnection(databaseType)

@@ -42,20 +42,20 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' DbConnectionオブジェクトを生成して返す
     ''' </summary>
-    Public Shared Function CreateConnection(ByVal databaseType As ProviderKind) As DbConnection
+    Public Shared Function CreateConnection(ByVal databaseType As AwDatabaseType) As DbConnection
         ' SQLite is the only provider that returns an object. Listed providers throw, and a value
-        ' outside ProviderKind returns Nothing.
+        ' outside AwDatabaseType returns Nothing.
         Select Case databaseType
-            Case ProviderKind.SQLite
+            Case AwDatabaseType.SQLite
                 Return New System.Data.SQLite.SQLiteConnection
 
-            Case ProviderKind.SqlServer
+            Case AwDatabaseType.SqlServer
                 Throw New Exception("未対応")
 
-            Case ProviderKind.SqlServerCompact
+            Case AwDatabaseType.SqlServerCompact
                 Throw New Exception("未対応")
 
-            Case ProviderKind.JetDatabase
+            Case AwDatabaseType.JetDatabase
                 Throw New Exception("未対応")
 
         End Select
@@ -64,18 +64,18 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' Same rule as CreateConnection: only SQLite produces an adapter.
     ''' </summary>
-    Public Shared Function CreateDataAdapter(ByVal databaseType As ProviderKind) As DbDataAdapter
+    Public Shared Function CreateDataAdapter(ByVal databaseType As AwDatabaseType) As DbDataAdapter
         Select Case databaseType
-            Case ProviderKind.SQLite
+            Case AwDatabaseType.SQLite
                 Return New System.Data.SQLite.SQLiteDataAdapter
 
-            Case ProviderKind.SqlServer
+            Case AwDatabaseType.SqlServer
                 Throw New Exception("未対応")
 
-            Case ProviderKind.SqlServerCompact
+            Case AwDatabaseType.SqlServerCompact
                 Throw New Exception("未対応")
 
-            Case ProviderKind.JetDatabase
+            Case AwDatabaseType.JetDatabase
                 Throw New Exception("未対応")
 
         End Select
@@ -84,18 +84,18 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' Same rule as CreateConnection: only SQLite produces a command.
     ''' </summary>
-    Public Shared Function CreateCommand(ByVal databaseType As ProviderKind) As DbCommand
+    Public Shared Function CreateCommand(ByVal databaseType As AwDatabaseType) As DbCommand
         Select Case databaseType
-            Case ProviderKind.SQLite
+            Case AwDatabaseType.SQLite
                 Return New System.Data.SQLite.SQLiteCommand
 
-            Case ProviderKind.SqlServer
+            Case AwDatabaseType.SqlServer
                 Throw New Exception("未対応")
 
-            Case ProviderKind.SqlServerCompact
+            Case AwDatabaseType.SqlServerCompact
                 Throw New Exception("未対応")
 
-            Case ProviderKind.JetDatabase
+            Case AwDatabaseType.JetDatabase
                 Throw New Exception("未対応")
 
         End Select
@@ -104,18 +104,18 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' Same rule as CreateConnection: only SQLite produces a parameter.
     ''' </summary>
-    Public Shared Function CreateParameter(ByVal databaseType As ProviderKind) As DbParameter
+    Public Shared Function CreateParameter(ByVal databaseType As AwDatabaseType) As DbParameter
         Select Case databaseType
-            Case ProviderKind.SQLite
+            Case AwDatabaseType.SQLite
                 Return New System.Data.SQLite.SQLiteParameter
 
-            Case ProviderKind.SqlServer
+            Case AwDatabaseType.SqlServer
                 Throw New Exception("未対応")
 
-            Case ProviderKind.SqlServerCompact
+            Case AwDatabaseType.SqlServerCompact
                 Throw New Exception("未対応")
 
-            Case ProviderKind.JetDatabase
+            Case AwDatabaseType.JetDatabase
                 Throw New Exception("未対応")
 
         End Select
@@ -124,18 +124,18 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' Same rule as CreateConnection: only SQLite produces a builder.
     ''' </summary>
-    Public Shared Function CreateConnectionStringBuilder(ByVal databaseType As ProviderKind) As DbConnectionStringBuilder
+    Public Shared Function CreateConnectionStringBuilder(ByVal databaseType As AwDatabaseType) As DbConnectionStringBuilder
         Select Case databaseType
-            Case ProviderKind.SQLite
+            Case AwDatabaseType.SQLite
                 Return New System.Data.SQLite.SQLiteConnectionStringBuilder
 
-            Case ProviderKind.SqlServer
+            Case AwDatabaseType.SqlServer
                 Throw New Exception("未対応")
 
-            Case ProviderKind.SqlServerCompact
+            Case AwDatabaseType.SqlServerCompact
                 Throw New Exception("未対応")
 
-            Case ProviderKind.JetDatabase
+            Case AwDatabaseType.JetDatabase
                 Throw New Exception("未対応")
 
         End Select

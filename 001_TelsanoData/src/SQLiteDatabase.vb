@@ -28,9 +28,9 @@ Public NotInheritable Class SQLiteDatabase
             Me.m_sqliteConnection.ConnectionString = Me.m_connectionString
 
             '   ファイルパスの抽出
-            pattern = "Data Source\=(.)+;"
+            pattern = "Data Source\=([^;]+)"
             ' A string without a matching part gives an empty path instead of an exception.
-            Me.m_dbFilePath = Regex.Match(Me.m_connectionString, pattern).Value
+            Me.m_dbFilePath = Regex.Match(Me.m_connectionString, pattern).Groups(1).Value
 
             ' Only single quotes at either end are removed.
             Me.m_dbFilePath = Me.m_dbFilePath.Trim(CChar("'"))
@@ -95,7 +95,7 @@ Public NotInheritable Class SQLiteDatabase
     ''' </summary>
     Public Overrides Function CanConnect() As Boolean
         Try
-            Dim hlpr As DbAccess = New DbAccess(ProviderKind.SQLite, Me.m_connectionString)
+            Dim hlpr As DbAccess = New DbAccess(AwDatabaseType.SQLite, Me.m_connectionString)
             ' needConnect True opens and closes the connection within this call.
             hlpr.ExecuteNonQuery(ResourceText.hv(174638047), True)
 

@@ -144,7 +144,7 @@ End Class
 Public NotInheritable Class CandidateLookup
 
 #Region "フィールド"
-    Private m_database_type As ProviderKind
+    Private m_database_type As AwDatabaseType
     Private m_connection_string As String
     Private m_can_search As Boolean = True
     Private m_database_helper As DbAccess
@@ -156,7 +156,7 @@ Public NotInheritable Class CandidateLookup
     ''' </summary>
     ''' <param name="databaseType">データベースタイプ</param>
     ''' <param name="connectionString">接続文字列</param>
-    Public Sub New(ByVal databaseType As ProviderKind, ByVal connectionString As String)
+    Public Sub New(ByVal databaseType As AwDatabaseType, ByVal connectionString As String)
         Me.m_database_type = databaseType
         Me.m_connection_string = connectionString
 
@@ -276,7 +276,7 @@ Public NotInheritable Class CandidateLookup
 
         dataSet = New DataTable
         ' The SQL differs by provider; the filter below is the same for both.
-        If (Me.m_database_type = ProviderKind.SQLite) Then
+        If (Me.m_database_type = AwDatabaseType.SQLite) Then
             sql = "SELECT * FROM zipcodes WHERE blk_kana LIKE '" + searchPrefix.Replace("'", "''") + "%'"
         Else
             sql = ResourceText.hv(174638371) + searchPrefix.Replace("'", "''") + "%'"
@@ -334,7 +334,7 @@ Public NotInheritable Class CandidateLookup
         '   検索
         dataSet = New DataTable
         Dim sql As String
-        If (Me.m_database_type = ProviderKind.SQLite) Then
+        If (Me.m_database_type = AwDatabaseType.SQLite) Then
             sql = ResourceText.hv(174638257) + tempTerm.Replace("'", "''") + "%'"
         Else
             sql = ResourceText.hv(174638128) + tempTerm.Replace("'", "''") + "%'"

@@ -5,7 +5,7 @@ using System;
 /// strings. Setters store values as given; ItemLookup.ToRecords does the trimming and the insert
 /// into the address.
 /// </summary>
-public sealed class LookupRecord
+public sealed class AddressRecord
 {
 	private string code = String.Empty;
 	private string name = String.Empty;
@@ -21,136 +21,136 @@ public sealed class LookupRecord
 	private string status = String.Empty;
 	private string reference = String.Empty;
 
-	public LookupRecord()
+	public AddressRecord()
 	{
 	}
 
-	public string GetCode()
+	public string GetShubetsu()
 	{
 		return code;
 	}
 
-	public void SetCode(string value)
+	public void SetShubetsu(string value)
 	{
 		code = value;
 	}
 
-	public string GetName()
+	public string GetRenban()
 	{
 		return name;
 	}
 
-	public void SetName(string value)
+	public void SetRenban(string value)
 	{
 		name = value;
 	}
 
-	public string GetAddress()
+	public string GetNumber()
 	{
 		return address;
 	}
 
-	public void SetAddress(string value)
+	public void SetNumber(string value)
 	{
 		address = value;
 	}
 
-	public string GetCity()
+	public string GetTodofuKanji()
 	{
 		return city;
 	}
 
-	public void SetCity(string value)
+	public void SetTodofuKanji(string value)
 	{
 		city = value;
 	}
 
-	public string GetRegion()
+	public string GetShikuchosonKanji()
 	{
 		return region;
 	}
 
-	public void SetRegion(string value)
+	public void SetShikuchosonKanji(string value)
 	{
 		region = value;
 	}
 
-	public string GetPostalCode()
+	public string GetTyoikikaKanji()
 	{
 		return postalCode;
 	}
 
-	public void SetPostalCode(string value)
+	public void SetTyoikikaKanji(string value)
 	{
 		postalCode = value;
 	}
 
-	public string GetPhone()
+	public string GetBiruKanji()
 	{
 		return phone;
 	}
 
-	public void SetPhone(string value)
+	public void SetBiruKanji(string value)
 	{
 		phone = value;
 	}
 
-	public string GetFax()
+	public string GetTodofuKana()
 	{
 		return fax;
 	}
 
-	public void SetFax(string value)
+	public void SetTodofuKana(string value)
 	{
 		fax = value;
 	}
 
-	public string GetEmail()
+	public string GetShikuchosonKana()
 	{
 		return email;
 	}
 
-	public void SetEmail(string value)
+	public void SetShikuchosonKana(string value)
 	{
 		email = value;
 	}
 
-	public string GetWebsite()
+	public string GetTyoikikaKana()
 	{
 		return website;
 	}
 
-	public void SetWebsite(string value)
+	public void SetTyoikikaKana(string value)
 	{
 		website = value;
 	}
 
-	public string GetNotes()
+	public string GetBiruKana()
 	{
 		return notes;
 	}
 
-	public void SetNotes(string value)
+	public void SetBiruKana(string value)
 	{
 		notes = value;
 	}
 
-	public string GetStatus()
+	public string GetShinjikicho()
 	{
 		return status;
 	}
 
-	public void SetStatus(string value)
+	public void SetShinjikicho(string value)
 	{
 		status = value;
 	}
 
-	public string GetReference()
+	public string GetShinjikichoKana()
 	{
 		return reference;
 	}
 
-	public void SetReference(string value)
+	public void SetShinjikichoKana(string value)
 	{
 		reference = value;
 	}

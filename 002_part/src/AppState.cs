@@ -3,39 +3,39 @@ using FenmeRa;
 using System.Windows.Forms;
 using Telsano.BaseData;
 
-public static class AppConfig
+public static class AppState
 {
-	public static SettingsStore ConfigStore;
+	public static SettingsStore SettingStore;
 
-	public static AppSettings CurrentSettings;
+	public static AppSettings Settings;
 
-	public static DatabaseKind SelectedKind;
+	public static DatabaseKind DatabaseKind;
 
-	public static string LastError;
+	public static string ConnectionString;
 
-	public static string SchemaPath;
+	public static string SQLitePath;
 
-	public static string CsvPath;
+	public static string SqlCompactPath;
 
-	public static string LogPath;
+	public static string JetPath;
 
-	public static string ImportPath;
+	public static string CreateMaterialPath;
 
-	public static string BackupPath;
+	public static string CreateQueryPath;
 
-	static AppConfig()
+	static AppState()
 	{
 		// The settings file and every path below sit under the application's start-up folder, so
 		// moving the executable moves them too.
-		AppConfig.ConfigStore = new SettingsStore(typeof(AppSettings), string.Concat(Application.StartupPath, StringTable.Get(1235705704), Application.ProductName, StringTable.Get(1235713406)));
-		AppConfig.CurrentSettings = new AppSettings();
+		AppState.SettingStore = new SettingsStore(typeof(AppSettings), string.Concat(Application.StartupPath, StringTable.Get(1235705704), Application.ProductName, StringTable.Get(1235713406)));
+		AppState.Settings = new AppSettings();
 		// SQLite is the default engine until the settings choose another.
-		AppConfig.SelectedKind = DatabaseKind.SQLite;
-		AppConfig.LastError = string.Empty;
-		AppConfig.SchemaPath = string.Concat(Application.StartupPath, StringTable.Get(1235713388));
-		AppConfig.CsvPath = string.Concat(Application.StartupPath, StringTable.Get(1235713432));
-		AppConfig.LogPath = string.Concat(Application.StartupPath, StringTable.Get(1235713417));
-		AppConfig.ImportPath = string.Concat(Application.StartupPath, StringTable.Get(1235713466));
-		AppConfig.BackupPath = string.Concat(Application.StartupPath, StringTable.Get(1235713493));
+		AppState.DatabaseKind = DatabaseKind.SQLite;
+		AppState.ConnectionString = string.Empty;
+		AppState.SQLitePath = string.Concat(Application.StartupPath, StringTable.Get(1235713388));
+		AppState.SqlCompactPath = string.Concat(Application.StartupPath, StringTable.Get(1235713432));
+		AppState.JetPath = string.Concat(Application.StartupPath, StringTable.Get(1235713417));
+		AppState.CreateMaterialPath = string.Concat(Application.StartupPath, StringTable.Get(1235713466));
+		AppState.CreateQueryPath = string.Concat(Application.StartupPath, StringTable.Get(1235713493));
 	}
 }

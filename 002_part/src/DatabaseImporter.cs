@@ -21,6 +21,11 @@ public sealed class DatabaseImporter
 		{
 			this.message = message;
 		}
+
+		public string Status()
+		{
+			return this.message;
+		}
 	}
 
 	public delegate void StatusChangedHandler(object sender, DatabaseImporter.StatusEventArgs e);
@@ -71,9 +76,9 @@ public sealed class DatabaseImporter
 
 	public bool BuildDatabase()
 	{
-		ResultTracker results = new ResultTracker();
-		DatabaseHandle database = null;
-		SchemaBuilder schema;
+		RowCounter results = new RowCounter();
+		DatabaseProvider database = null;
+		DbAccess schema;
 		string sql;
 
 		this.OnStatus(StringTable.Get(1235700510));
@@ -84,12 +89,12 @@ public sealed class DatabaseImporter
 			switch (this.databaseType)
 			{
 				case AwDatabaseType.SqlServer:
-					database = ConnectionFactory.Create(this.serverName, this.databaseName);
+					database = ConnectionFactory.CreateProvider(this.serverName, this.databaseName);
 					break;
 				case AwDatabaseType.SQLite:
 				case AwDatabaseType.SqlServerCompact:
 				case AwDatabaseType.JetDatabase:
-					database = ConnectionFactory.Create(this.databaseType, this.databaseName);
+					database = ConnectionFactory.CreateProvider(this.kind, this.databaseName);
 					break;
 			}
 		}
@@ -102,11 +107,11 @@ public sealed class DatabaseImporter
 		// delete fails, the build stops before anything is created.
 		if (database != null && database.Exists())
 		{
-			results.Add(database.Delete());
+			results.Record(database.Delete());
 		}
-		// ResultTracker counts errors across every step so far, so each check also sees earlier
+		// RowCounter counts errors across every step so far, so each check also sees earlier
 		// failures.
-		if (0 < results.ErrorCount())
+		if (0 < results.GetNegativeCount())
 		{
 			// An empty message clears the status shown to listeners.
 			this.OnStatus(string.Empty);
@@ -114,12 +119,12 @@ public sealed class DatabaseImporter
 		}
 		if (database != null)
 		{
-			results.Add(database.Create());
+			results.Record(database.Create());
 		}
 
-		schema = new SchemaBuilder(this.kind, this.databaseName);
-		results.Add(schema.Open());
-		if (0 < results.ErrorCount())
+		schema = new DbAccess(this.kind, this.databaseName);
+		results.Record(schema.Open());
+		if (0 < results.GetNegativeCount())
 		{
 			this.OnStatus(string.Empty);
 			return false;
@@ -130,7 +135,7 @@ public sealed class DatabaseImporter
 			case AwDatabaseType.SQLite:
 				sql = StringTable.Get(1235700515) + StringTable.Get(1235700551)
 					+ StringTable.Get(1235700604) + StringTable.Get(1235700587);
-				results.Add(schema.Execute(sql, false));
+				results.Record(schema.ExecuteCommand(sql, false));
 				sql = StringTable.Get(1235700627) + StringTable.Get(1235700663)
 					+ StringTable.Get(1235700654) + StringTable.Get(1235700677)
 					+ StringTable.Get(1235700721) + StringTable.Get(1235700719)
@@ -139,13 +144,13 @@ public sealed class DatabaseImporter
 					+ StringTable.Get(1235700351) + StringTable.Get(1235700374)
 					+ StringTable.Get(1235700365) + StringTable.Get(1235700410)
 					+ StringTable.Get(1235700432) + StringTable.Get(1235700587);
-				results.Add(schema.Execute(sql, false));
+				results.Record(schema.ExecuteCommand(sql, false));
 				break;
 			case AwDatabaseType.SqlServer:
 			case AwDatabaseType.SqlServerCompact:
 				sql = StringTable.Get(1235700515) + StringTable.Get(1235700476)
 					+ StringTable.Get(1235698963) + StringTable.Get(1235700587);
-				results.Add(schema.Execute(sql, false));
+				results.Record(schema.ExecuteCommand(sql, false));
 				sql = StringTable.Get(1235700627) + StringTable.Get(1235699004)
 					+ StringTable.Get(1235698987) + StringTable.Get(1235699014)
 					+ StringTable.Get(1235699070) + StringTable.Get(1235699102)
@@ -154,12 +159,12 @@ public sealed class DatabaseImporter
 					+ StringTable.Get(1235698744) + StringTable.Get(1235698777)
 					+ StringTable.Get(1235698810) + StringTable.Get(1235698841)
 					+ StringTable.Get(1235700432) + StringTable.Get(1235700587);
-				results.Add(schema.Execute(sql, false));
+				results.Record(schema.ExecuteCommand(sql, false));
 				break;
 			case AwDatabaseType.JetDatabase:
 				sql = StringTable.Get(1235700515) + StringTable.Get(1235698873)
 					+ StringTable.Get(1235698899) + StringTable.Get(1235700587);
-				results.Add(schema.Execute(sql, false));
+				results.Record(schema.ExecuteCommand(sql, false));
 				sql = StringTable.Get(1235700627) + StringTable.Get(1235698935)
 					+ StringTable.Get(1235698915) + StringTable.Get(1235699487)
 					+ StringTable.Get(1235699504) + StringTable.Get(1235699499)
@@ -168,39 +173,39 @@ public sealed class DatabaseImporter
 					+ StringTable.Get(1235699676) + StringTable.Get(1235699696)
 					+ StringTable.Get(1235699220) + StringTable.Get(1235699214)
 					+ StringTable.Get(1235700432) + StringTable.Get(1235700587);
-				results.Add(schema.Execute(sql, false));
+				results.Record(schema.ExecuteCommand(sql, false));
 				break;
 		}
 
 		sql = StringTable.Get(1235699233) + StringTable.Get(1235699291);
-		results.Add(schema.Execute(sql, false));
+		results.Record(schema.ExecuteCommand(sql, false));
 		sql = StringTable.Get(1235699300) + StringTable.Get(1235699341);
-		results.Add(schema.Execute(sql, false));
-		if (0 < results.ErrorCount())
+		results.Record(schema.ExecuteCommand(sql, false));
+		if (0 < results.GetNegativeCount())
 		{
 			this.OnStatus(string.Empty);
 			return false;
 		}
 
 		// The schema connection is closed before importing because each import opens its own
-		// RecordWriter.
-		results.Add(schema.Close());
+		// TableGateway.
+		results.Record(schema.Close());
 		this.OnStatus(string.Empty);
 
 		this.OnStatus(StringTable.Get(1235699389));
 		// A failed area import does not stop the office import. The final result still reports it,
 		// through the shared tracker.
-		results.Add(this.ImportAreaFile(this.areaFilePath));
+		results.Record(this.ImportAreaFile(this.areaFilePath));
 		this.OnStatus(StringTable.Get(1235699392));
-		results.Add(this.ImportOfficeFile(this.officeFilePath));
+		results.Record(this.ImportOfficeFile(this.officeFilePath));
 		this.OnStatus(StringTable.Get(1235697941));
 		if (database != null)
 		{
-			results.Add(database.Optimize());
+			results.Record(database.Compact());
 		}
 		this.OnStatus(string.Empty);
 
-		return results.ErrorCount() == 0;
+		return results.GetNegativeCount() == 0;
 	}
 
 	/// <summary>
@@ -264,13 +269,13 @@ public sealed class DatabaseImporter
 		int continuation = 0;
 		int recordCount = 0;
 		int batchCount = 0;
-		ResultTracker results = new ResultTracker();
+		RowCounter results = new RowCounter();
 		StreamReader reader = null;
 
 		try
 		{
-			RecordWriter writer = new RecordWriter(this.kind, this.databaseName, StringTable.Get(1235697956));
-			writer.Write(StringTable.Get(1235697961));
+			TableGateway writer = new TableGateway(this.kind, this.databaseName, StringTable.Get(1235697956));
+			writer.LoadTable(StringTable.Get(1235697961));
 			reader = new StreamReader(path, Encoding.GetEncoding(932));
 			// An empty file leaves line null, so the first Split throws and the method returns
 			// false.
@@ -284,7 +289,7 @@ public sealed class DatabaseImporter
 				if (1000 <= batchCount)
 				{
 					this.OnStatus(StringTable.Get(1235697996) + recordCount.ToString(StringTable.Get(1235698053)));
-					results.Add(writer.Flush());
+					results.Record(writer.SaveAdded());
 					Cursor cursor = Cursor.Current;
 					Application.DoEvents();
 					Cursor.Current = cursor;
@@ -404,7 +409,7 @@ public sealed class DatabaseImporter
 						this.areaLookup.Add(key, value);
 					}
 
-					results.Add(writer.Write(columns, values, false));
+					results.Record(writer.AddRow(columns, values, false));
 					townKana = string.Empty;
 					town = string.Empty;
 					recordCount++;
@@ -414,7 +419,7 @@ public sealed class DatabaseImporter
 				line = nextLine;
 			}
 			while (nextLine != string.Empty);
-			results.Add(writer.Flush());
+			results.Record(writer.SaveAdded());
 		}
 		catch
 		{
@@ -430,7 +435,7 @@ public sealed class DatabaseImporter
 		}
 
 		GC.Collect();
-		if (0 < results.ErrorCount())
+		if (0 < results.GetNegativeCount())
 		{
 			success = false;
 		}
@@ -464,20 +469,20 @@ public sealed class DatabaseImporter
 		object[] values = new object[13];
 		int recordCount = 0;
 		int batchCount = 0;
-		ResultTracker results = new ResultTracker();
+		RowCounter results = new RowCounter();
 		StreamReader reader = null;
 
 		try
 		{
-			RecordWriter writer = new RecordWriter(this.kind, this.databaseName, StringTable.Get(1235697956));
-			writer.Write(StringTable.Get(1235697961));
+			TableGateway writer = new TableGateway(this.kind, this.databaseName, StringTable.Get(1235697956));
+			writer.LoadTable(StringTable.Get(1235697961));
 			reader = new StreamReader(path, Encoding.GetEncoding(932));
 			while (0 <= reader.Peek())
 			{
 				if (1000 <= batchCount)
 				{
 					this.OnStatus(StringTable.Get(1235698125) + recordCount.ToString(StringTable.Get(1235698053)));
-					results.Add(writer.Flush());
+					results.Record(writer.SaveAdded());
 					Cursor cursor = Cursor.Current;
 					Application.DoEvents();
 					Cursor.Current = cursor;
@@ -525,11 +530,11 @@ public sealed class DatabaseImporter
 					}
 				}
 
-				results.Add(writer.Write(columns, values, false));
+				results.Record(writer.AddRow(columns, values, false));
 				recordCount++;
 				batchCount++;
 			}
-			results.Add(writer.Flush());
+			results.Record(writer.SaveAdded());
 		}
 		catch
 		{
@@ -545,7 +550,7 @@ public sealed class DatabaseImporter
 		}
 
 		GC.Collect();
-		if (0 < results.ErrorCount())
+		if (0 < results.GetNegativeCount())
 		{
 			success = false;
 		}

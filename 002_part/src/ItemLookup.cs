@@ -11,7 +11,7 @@ public sealed class ItemLookup
 	private DatabaseKind kind;
 	private string connectionString;
 
-	private SchemaBuilder schema;
+	private DbAccess schema;
 	private bool ready = true;
 
 	public ItemLookup(DatabaseKind databaseKind, string settings)
@@ -21,7 +21,7 @@ public sealed class ItemLookup
 		// A failure here is swallowed; whether the object is usable is decided by CheckDatabase.
 		try
 		{
-			schema = new SchemaBuilder(kind, connectionString);
+			schema = new DbAccess(kind, connectionString);
 		}
 		catch
 		{
@@ -29,12 +29,12 @@ public sealed class ItemLookup
 		ready = CheckDatabase();
 	}
 
-	public LookupRecord[] SearchByCode(string value)
+	public AddressRecord[] SearchByCode(string value)
 	{
 		return SearchByCode(value, 0);
 	}
 
-	public LookupRecord[] SearchByCode(string value, int limit)
+	public AddressRecord[] SearchByCode(string value, int limit)
 	{
 		// value must not be null, because it is trimmed before the ready check.
 		string code = value.Trim();
@@ -51,17 +51,17 @@ public sealed class ItemLookup
 		code = code.Replace(StringTable.kp(1235700856), String.Empty);
 		DataTable table = new DataTable();
 		string sql = StringTable.kp(1235700833) + EscapeLiteral(code) + StringTable.kp(1235700913);
-		schema.cv(table, sql, true);
+		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		return ToRecords(view, limit);
 	}
 
-	public LookupRecord[] SearchByPrefix(string value)
+	public AddressRecord[] SearchByPrefix(string value)
 	{
 		return SearchByPrefix(value, 0);
 	}
 
-	public LookupRecord[] SearchByPrefix(string value, int limit)
+	public AddressRecord[] SearchByPrefix(string value, int limit)
 	{
 		string text = RemoveSymbols(value.Trim());
 		string sql;
@@ -99,7 +99,7 @@ public sealed class ItemLookup
 		{
 			sql = StringTable.kp(1235701618) + EscapeLiteral(prefix) + StringTable.kp(1235700913);
 		}
-		schema.cv(table, sql, true);
+		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		// Tries leading parts of text from longest to shortest and keeps the first filter that
 		// leaves a row. For "ABCD" that is ABCD, ABC, AB, then A. If none matches, the view stays
@@ -115,12 +115,12 @@ public sealed class ItemLookup
 		return ToRecords(view, limit);
 	}
 
-	public LookupRecord[] SearchByName(string value)
+	public AddressRecord[] SearchByName(string value)
 	{
 		return SearchByName(value, 0);
 	}
 
-	public LookupRecord[] SearchByName(string value, int limit)
+	public AddressRecord[] SearchByName(string value, int limit)
 	{
 		string text = RemoveSymbols(value.Trim());
 		if (!ready)
@@ -141,19 +141,19 @@ public sealed class ItemLookup
 		{
 			sql = StringTable.kp(1235701357) + EscapeLiteral(text) + StringTable.kp(1235700913);
 		}
-		schema.cv(table, sql, true);
+		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		// The query result is narrowed again in memory by the same text.
 		view.RowFilter = StringTable.kp(1235701474) + text + StringTable.kp(1235701755);
 		return ToRecords(view, limit);
 	}
 
-	public LookupRecord[] SearchByAlias(string value)
+	public AddressRecord[] SearchByAlias(string value)
 	{
 		return SearchByAlias(value, 0);
 	}
 
-	public LookupRecord[] SearchByAlias(string value, int limit)
+	public AddressRecord[] SearchByAlias(string value, int limit)
 	{
 		string text = RemoveSymbols(value.Trim());
 		if (!ready)
@@ -166,18 +166,18 @@ public sealed class ItemLookup
 		}
 		DataTable table = new DataTable();
 		string sql = StringTable.kp(1235699998) + EscapeLiteral(text) + StringTable.kp(1235700913);
-		schema.cv(table, sql, true);
+		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		view.RowFilter = StringTable.kp(1235700008) + text + StringTable.kp(1235701755);
 		return ToRecords(view, limit);
 	}
 
-	public LookupRecord[] SearchByKeyword(string value)
+	public AddressRecord[] SearchByKeyword(string value)
 	{
 		return SearchByKeyword(value, 0);
 	}
 
-	public LookupRecord[] SearchByKeyword(string value, int limit)
+	public AddressRecord[] SearchByKeyword(string value, int limit)
 	{
 		string text = RemoveSymbols(value.Trim());
 		if (!ready)
@@ -190,7 +190,7 @@ public sealed class ItemLookup
 		}
 		DataTable table = new DataTable();
 		string sql = StringTable.kp(1235700039) + EscapeLiteral(text) + StringTable.kp(1235700913);
-		schema.cv(table, sql, true);
+		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		view.RowFilter = StringTable.kp(1235700114) + text + StringTable.kp(1235701755);
 		return ToRecords(view, limit);
@@ -221,7 +221,7 @@ public sealed class ItemLookup
 
 	public string GetErrorMessage()
 	{
-		return schema.cv();
+		return schema.GetErrorMessage();
 	}
 
 	public bool IsReady()
@@ -246,8 +246,8 @@ public sealed class ItemLookup
 			{
 				DataTable table = new DataTable();
 				string sql = StringTable.kp(1235700106);
-				SchemaBuilder builder = new SchemaBuilder(kind, connectionString);
-				if (!builder.cv(table, sql, true))
+				DbAccess builder = new DbAccess(kind, connectionString);
+				if (!builder.FillDataTable(table, sql, true))
 				{
 					result = false;
 				}
@@ -274,10 +274,10 @@ public sealed class ItemLookup
 	/// A limit of 0 or less means no limit; a limit of 3 over 10 rows gives 3 records. Zero rows
 	/// give null.
 	/// </summary>
-	private LookupRecord[] ToRecords(DataView source, int limit)
+	private AddressRecord[] ToRecords(DataView source, int limit)
 	{
 		DataView view = source;
-		LookupRecord[] records;
+		AddressRecord[] records;
 		int count = view.Count;
 		if (0 < limit && limit < view.Count)
 		{
@@ -285,10 +285,10 @@ public sealed class ItemLookup
 		}
 		if (view != null && 0 < count)
 		{
-			records = new LookupRecord[count];
+			records = new AddressRecord[count];
 			for (int index = 0; index < count; index += 1)
 			{
-				records[index] = new LookupRecord();
+				records[index] = new AddressRecord();
 			}
 		}
 		else
@@ -297,21 +297,21 @@ public sealed class ItemLookup
 		}
 		for (int row = 0; row < count; row += 1)
 		{
-			records[row].SetCode(view[row][StringTable.kp(1235700192)].ToString().Trim());
-			records[row].SetName(view[row][StringTable.kp(1235699734)].ToString().Trim());
+			records[row].SetShubetsu(view[row][StringTable.kp(1235700192)].ToString().Trim());
+			records[row].SetRenban(view[row][StringTable.kp(1235699734)].ToString().Trim());
 			// The trimmed address needs at least three characters, because Insert throws on a
 			// shorter one.
-			records[row].SetAddress(view[row][StringTable.kp(1235699716)].ToString().Trim().Insert(3, StringTable.kp(1235700848)));
-			records[row].SetCity(view[row][StringTable.kp(1235699722)].ToString().Trim());
-			records[row].SetRegion(view[row][StringTable.kp(1235699770)].ToString().Trim());
-			records[row].SetPostalCode(view[row][StringTable.kp(1235699754)].ToString().Trim());
-			records[row].SetPhone(view[row][StringTable.kp(1235699802)].ToString().Trim());
-			records[row].SetFax(view[row][StringTable.kp(1235699786)].ToString().Trim());
-			records[row].SetEmail(view[row][StringTable.kp(1235699835)].ToString().Trim());
-			records[row].SetWebsite(view[row][StringTable.kp(1235699860)].ToString().Trim());
-			records[row].SetNotes(view[row][StringTable.kp(1235699845)].ToString().Trim());
-			records[row].SetStatus(view[row][StringTable.kp(1235699894)].ToString().Trim());
-			records[row].SetReference(view[row][StringTable.kp(1235699877)].ToString().Trim());
+			records[row].SetNumber(view[row][StringTable.kp(1235699716)].ToString().Trim().Insert(3, StringTable.kp(1235700848)));
+			records[row].SetTodofuKanji(view[row][StringTable.kp(1235699722)].ToString().Trim());
+			records[row].SetShikuchosonKanji(view[row][StringTable.kp(1235699770)].ToString().Trim());
+			records[row].SetTyoikikaKanji(view[row][StringTable.kp(1235699754)].ToString().Trim());
+			records[row].SetBiruKanji(view[row][StringTable.kp(1235699802)].ToString().Trim());
+			records[row].SetTodofuKana(view[row][StringTable.kp(1235699786)].ToString().Trim());
+			records[row].SetShikuchosonKana(view[row][StringTable.kp(1235699835)].ToString().Trim());
+			records[row].SetTyoikikaKana(view[row][StringTable.kp(1235699860)].ToString().Trim());
+			records[row].SetBiruKana(view[row][StringTable.kp(1235699845)].ToString().Trim());
+			records[row].SetShinjikicho(view[row][StringTable.kp(1235699894)].ToString().Trim());
+			records[row].SetShinjikichoKana(view[row][StringTable.kp(1235699877)].ToString().Trim());
 		}
 		return records;
 	}

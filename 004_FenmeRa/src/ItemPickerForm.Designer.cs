@@ -12,7 +12,7 @@ public sealed class ItemPickerForm : System.Windows.Forms.Form
     private int selectedIndex;
 
 
-    public ItemPickerForm(ListEntry[] entries)
+    public ItemPickerForm(AddressRecord[] entries)
     {
         InitializeComponent();
         LoadEntries(entries);
@@ -79,16 +79,16 @@ public sealed class ItemPickerForm : System.Windows.Forms.Form
         return selectedIndex;
     }
 
-    private void LoadEntries(ListEntry[] entries)
+    private void LoadEntries(AddressRecord[] entries)
     {
         this.Text = ResourceStrings.gp(-962749415) + entries.Length.ToString() + ResourceStrings.gp(-962749328);
         int index;
         for (index = 0; index < entries.Length; index++) {
             String suffix = String.Empty;
-            if (entries[index].fd() != String.Empty) {
-                suffix = ResourceStrings.gp(-962749373) + entries[index].fd() + ResourceStrings.gp(-962753859);
+            if (entries[index].GetShinjikicho() != String.Empty) {
+                suffix = ResourceStrings.gp(-962749373) + entries[index].GetShinjikicho() + ResourceStrings.gp(-962753859);
             }
-            this.contractsListBox.Items.Add(entries[index].ev() + entries[index].ew() + entries[index].ex() + entries[index].ey() + suffix);
+            this.contractsListBox.Items.Add(entries[index].GetTodofuKanji() + entries[index].GetShikuchosonKanji() + entries[index].GetTyoikikaKanji() + entries[index].GetBiruKanji() + suffix);
         }
     }
 

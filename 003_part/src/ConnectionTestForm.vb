@@ -50,8 +50,8 @@ Public NotInheritable Class ConnectionTestForm
 
         ' One connection and one builder of the given kind are kept for the dialog's lifetime and
         ' reused by every test.
-        Me.dataAccessor = ConnectionFactory.gx(kind)
-        Me.dbConnectionBuilder = ConnectionFactory.nr(kind)
+        Me.dataAccessor = ConnectionFactory.CreateConnection(kind)
+        Me.dbConnectionBuilder = ConnectionFactory.CreateConnectionStringBuilder(kind)
 
     End Sub
 

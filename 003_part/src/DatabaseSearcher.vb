@@ -385,21 +385,21 @@ Public NotInheritable Class DatabaseSearcher
         For j = 0 To count - 1
             ' Every column is read by name and trimmed, and a DBNull value becomes an empty
             ' string.
-            records(j).hv(dv(j)(StringResources.la(-1317559789)).ToString().Trim())
-            records(j).hw(dv(j)(StringResources.la(-1317559803)).ToString().Trim())
+            records(j).SetShubetsu(dv(j)(StringResources.la(-1317559789)).ToString().Trim())
+            records(j).SetRenban(dv(j)(StringResources.la(-1317559803)).ToString().Trim())
             ' The trimmed code must be at least 3 characters long or Insert throws. "1234567"
             ' becomes "123", then the inserted string, then "4567".
-            records(j).hx(dv(j)(StringResources.la(-1317559753)).ToString().Trim().Insert(3, StringResources.la(-1317558685)))
-            records(j).hy(dv(j)(StringResources.la(-1317559767)).ToString().Trim())
-            records(j).hz(dv(j)(StringResources.la(-1317559719)).ToString().Trim())
-            records(j).ia(dv(j)(StringResources.la(-1317559735)).ToString().Trim())
-            records(j).ib(dv(j)(StringResources.la(-1317559687)).ToString().Trim())
-            records(j).ic(dv(j)(StringResources.la(-1317559703)).ToString().Trim())
-            records(j).id(dv(j)(StringResources.la(-1317559400)).ToString().Trim())
-            records(j).ie(dv(j)(StringResources.la(-1317559417)).ToString().Trim())
-            records(j).ig(dv(j)(StringResources.la(-1317559370)).ToString().Trim())
-            records(j).ih(dv(j)(StringResources.la(-1317559387)).ToString().Trim())
-            records(j).ii(dv(j)(StringResources.la(-1317559338)).ToString().Trim())
+            records(j).SetNumber(dv(j)(StringResources.la(-1317559753)).ToString().Trim().Insert(3, StringResources.la(-1317558685)))
+            records(j).SetTodofuKanji(dv(j)(StringResources.la(-1317559767)).ToString().Trim())
+            records(j).SetShikuchosonKanji(dv(j)(StringResources.la(-1317559719)).ToString().Trim())
+            records(j).SetTyoikikaKanji(dv(j)(StringResources.la(-1317559735)).ToString().Trim())
+            records(j).SetBiruKanji(dv(j)(StringResources.la(-1317559687)).ToString().Trim())
+            records(j).SetTodofuKana(dv(j)(StringResources.la(-1317559703)).ToString().Trim())
+            records(j).SetShikuchosonKana(dv(j)(StringResources.la(-1317559400)).ToString().Trim())
+            records(j).SetTyoikikaKana(dv(j)(StringResources.la(-1317559417)).ToString().Trim())
+            records(j).SetBiruKana(dv(j)(StringResources.la(-1317559370)).ToString().Trim())
+            records(j).SetShinjikicho(dv(j)(StringResources.la(-1317559387)).ToString().Trim())
+            records(j).SetShinjikichoKana(dv(j)(StringResources.la(-1317559338)).ToString().Trim())
         Next
 
         Return records

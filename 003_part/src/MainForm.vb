@@ -344,21 +344,21 @@ Public NotInheritable Class MainForm
     EnableControlBox(False)
     Dim resultCreated As Boolean
     resultCreated = False
-    Dim yubinDB As DatabaseMigrator
+    Dim yubinDB As DatabaseImporter
 
     Select Case AppState.Settings.DatabaseType
       Case AwDatabaseType.SqlServer
-        yubinDB = New DatabaseMigrator(AppState.Settings.DatabaseType, AppState.Settings.SqlSysDatabaseConnectionString, AppState.Settings.SqlYubinDatabaseConnectionString, sqliteMaterialFullpath, sqliteQueryFullpath)
-        yubinDB.SetStatusHandler(AddressOf HandleChangeStatus)
-        resultCreated = yubinDB.CreateDatabase()
+        yubinDB = New DatabaseImporter(AppState.Settings.DatabaseType, AppState.Settings.SqlSysDatabaseConnectionString, AppState.Settings.SqlYubinDatabaseConnectionString, sqliteMaterialFullpath, sqliteQueryFullpath)
+        yubinDB.AddStatusHandler(AddressOf HandleChangeStatus)
+        resultCreated = yubinDB.BuildDatabase()
       Case AwDatabaseType.SQLite, _
         AwDatabaseType.SqlServerCompact, _
         AwDatabaseType.JetDatabase
         ' File-based kinds get an empty system connection string and use the string built by
         ' GetDatabaseSetup.
-        yubinDB = New DatabaseMigrator(AppState.Settings.DatabaseType, String.Empty, AppState.ConnectionString, sqliteMaterialFullpath, sqliteQueryFullpath)
-        yubinDB.SetStatusHandler(AddressOf HandleChangeStatus)
-        resultCreated = yubinDB.CreateDatabase()
+        yubinDB = New DatabaseImporter(AppState.Settings.DatabaseType, String.Empty, AppState.ConnectionString, sqliteMaterialFullpath, sqliteQueryFullpath)
+        yubinDB.AddStatusHandler(AddressOf HandleChangeStatus)
+        resultCreated = yubinDB.BuildDatabase()
     End Select
 
     ' The settings may have changed in the dialogs above, so the connection string and menus are
@@ -961,8 +961,8 @@ Public NotInheritable Class MainForm
 
 #Region " Method - Event Method - Changing DB "
 
-  Private Sub HandleChangeStatus(ByVal sender As Object, ByVal e As DatabaseMigrator.MigrationProgressEventArgs)
-    ' Called by the migrator during CreateDatabase, which runs on the UI thread. Update forces the
+  Private Sub HandleChangeStatus(ByVal sender As Object, ByVal e As DatabaseImporter.StatusEventArgs)
+    ' Called by the importer during CreateDatabase, which runs on the UI thread. Update forces the
     ' new text to paint while the message loop is blocked.
     statusLabelDb.Text = e.Status()
     statusBar.Update()

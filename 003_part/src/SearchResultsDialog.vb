@@ -28,14 +28,14 @@ Public NotInheritable Class SearchResultsDialog
         For i As Integer = 0 To searchResult.Length - 1
 
             Dim addText As String = String.Empty
-            ' ih is appended in brackets only when it is not empty.
-            If searchResult(i).ih() <> String.Empty Then
-                addText = "[" & searchResult(i).ih() & "] "
+            ' The office name is appended in brackets only when it is not empty.
+            If searchResult(i).GetShinjikicho() <> String.Empty Then
+                addText = "[" & searchResult(i).GetShinjikicho() & "] "
             End If
 
             ' Item i shows searchResult(i), so the selected index maps straight back into the
             ' array.
-            Me.listCandidate.Items.Add(searchResult(i).hy() & searchResult(i).hz() & searchResult(i).ia() & searchResult(i).ib() & addText)
+            Me.listCandidate.Items.Add(searchResult(i).GetTodofuKanji() & searchResult(i).GetShikuchosonKanji() & searchResult(i).GetTyoikikaKanji() & searchResult(i).GetBiruKanji() & addText)
         Next
 
     End Sub

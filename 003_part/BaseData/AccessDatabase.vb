@@ -43,6 +43,10 @@ Public NotInheritable Class AccessDatabase
 
 #End Region
 
+    Public Overrides Function Exists() As Boolean
+        Return Me.ExistsDatabase
+    End Function
+
 #End Region
 
 #Region "コンストラクタ"

@@ -18,5 +18,17 @@ Public MustInherit Class DatabaseProvider
     ''' </summary>
     Public MustOverride Function Compact() As Boolean
 
+    ''' <summary>
+    ''' データベースが存在するか確認する
+    ''' </summary>
+    Public MustOverride Function Exists() As Boolean
+
+    ''' <summary>
+    ''' データベースに接続できるか確認する。接続先のデータベースがあればTrueを返す。
+    ''' </summary>
+    Public Function CanConnect() As Boolean
+        Return Me.Exists()
+    End Function
+
 
 End Class

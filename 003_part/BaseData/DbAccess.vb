@@ -25,6 +25,11 @@ Public NotInheritable Class DbAccess
 
     Private m_DatabaseName As String
 
+    ''' <summary>
+    ''' 最後に失敗した処理のエラーメッセージ
+    ''' </summary>
+    Private m_ErrorMessage As String = String.Empty
+
 #End Region
 
     ''' <summary>
@@ -53,6 +58,9 @@ Public NotInheritable Class DbAccess
     Public Function GetDataSource() As String
         Return Me.m_Connection.DataSource
     End Function
+    Public Function GetErrorMessage() As String
+        Return Me.m_ErrorMessage
+    End Function
 
     ''' <summary>
     ''' データベースに接続する
@@ -67,7 +75,8 @@ Public NotInheritable Class DbAccess
             End If
 
             Return True
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return False
         End Try
     End Function
@@ -86,7 +95,8 @@ Public NotInheritable Class DbAccess
             End If
 
             Return True
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return False
         End Try
     End Function
@@ -130,7 +140,8 @@ Public NotInheritable Class DbAccess
 
             Return True
 
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return False
         Finally
             ' When openClose is True, this also closes a connection the caller had opened before
@@ -174,7 +185,8 @@ Public NotInheritable Class DbAccess
 
             Return True
 
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return False
         Finally
             If openClose Then
@@ -208,7 +220,8 @@ Public NotInheritable Class DbAccess
 
             Return True
 
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return False
         Finally
             If openClose Then
@@ -243,7 +256,8 @@ Public NotInheritable Class DbAccess
 
             Return True
 
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return False
         Finally
             If openClose Then
@@ -277,7 +291,8 @@ Public NotInheritable Class DbAccess
             Return m_Command.ExecuteScalar()
 
 
-        Catch
+        Catch ex As Exception
+            Me.m_ErrorMessage = ex.Message
             Return Nothing
         Finally
             If openClose Then

@@ -46,7 +46,7 @@ Public NotInheritable Class SQLiteProvider
     End Property
 
     ''' <summary>データベースファイルが存在するか確認する</summary>
-    Public Function Exists() As Boolean
+    Public Overrides Function Exists() As Boolean
         Return File.Exists(Me.databasePath)
     End Function
 

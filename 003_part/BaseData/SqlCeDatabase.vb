@@ -51,6 +51,10 @@ Public NotInheritable Class SqlCeDatabase
 
 #End Region
 
+    Public Overrides Function Exists() As Boolean
+        Return Me.ExistsDatabase
+    End Function
+
 #End Region
 
 #Region "コンストラクタ"

@@ -112,6 +112,10 @@ Public NotInheritable Class SqlServerDatabase
 
 #End Region
 
+    Public Overrides Function Exists() As Boolean
+        Return Me.ExistsDatabase
+    End Function
+
 #End Region
 
 #Region "データベースを作成する"

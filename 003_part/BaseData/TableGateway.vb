@@ -41,14 +41,14 @@ Public NotInheritable Class TableGateway
     ''' </summary>
     Public Sub New(ByVal kind As DatabaseKind, ByVal connectionString As String, ByVal tableName As String)
         Me.kind = kind
-        Me.connection = ConnectionFactory.gx(kind)
-        Me.adapter = ConnectionFactory.no(kind)
-        Me.selectCommand = ConnectionFactory.np(kind)
-        Me.updateCommand = ConnectionFactory.np(kind)
-        Me.insertCommand = ConnectionFactory.np(kind)
-        Me.deleteCommand = ConnectionFactory.np(kind)
-        Me.schemaAdapter = ConnectionFactory.no(kind)
-        Me.checkCommand = ConnectionFactory.np(kind)
+        Me.connection = ConnectionFactory.CreateConnection(kind)
+        Me.adapter = ConnectionFactory.CreateDataAdapter(kind)
+        Me.selectCommand = ConnectionFactory.CreateCommand(kind)
+        Me.updateCommand = ConnectionFactory.CreateCommand(kind)
+        Me.insertCommand = ConnectionFactory.CreateCommand(kind)
+        Me.deleteCommand = ConnectionFactory.CreateCommand(kind)
+        Me.schemaAdapter = ConnectionFactory.CreateDataAdapter(kind)
+        Me.checkCommand = ConnectionFactory.CreateCommand(kind)
         Me.connectionString = connectionString
         Me.tableName = tableName
         Me.connection.ConnectionString = Me.connectionString
@@ -786,7 +786,7 @@ Public NotInheritable Class TableGateway
         'DBに応じて生成するSQL文を変更
         'パラメータに更新後の値を設定
         For Each ci As ColumnInfo In Me.columnInfos
-            prm = ConnectionFactory.nq(kind)
+            prm = ConnectionFactory.CreateParameter(kind)
             If ci.IsWritable = True Then
                 prm.ParameterName = StringResources.la(-1317557152) + ci.ColumnName
                 prm.SourceColumn = ci.ColumnName
@@ -798,7 +798,7 @@ Public NotInheritable Class TableGateway
         Next
         'パラメータに更新前の値を設定
         For Each ci As ColumnInfo In Me.columnInfos
-            prm = ConnectionFactory.nq(kind)
+            prm = ConnectionFactory.CreateParameter(kind)
             If ci.IsKey = True Then
                 prm.ParameterName = StringResources.la(-1317556841) + ci.ColumnName
                 prm.SourceColumn = ci.ColumnName
@@ -866,7 +866,7 @@ Public NotInheritable Class TableGateway
         'DBに応じて生成するSQL文を変更
         'パラメータに更新後の値を設定
         For Each ci As ColumnInfo In Me.columnInfos
-            prm = ConnectionFactory.nq(kind)
+            prm = ConnectionFactory.CreateParameter(kind)
             ' Columns that are neither key nor writable are left out of the INSERT and left to the
             ' database.
             If ci.IsKey = True OrElse ci.IsWritable = True Then
@@ -924,7 +924,7 @@ Public NotInheritable Class TableGateway
         'DBに応じて生成するSQL文を変更
         'パラメータに削除対象の値を設定
         For Each ci As ColumnInfo In Me.columnInfos
-            prm = ConnectionFactory.nq(kind)
+            prm = ConnectionFactory.CreateParameter(kind)
             If ci.IsKey = True Then
                 prm.ParameterName = StringResources.la(-1317556749) + ci.ColumnName
                 prm.SourceColumn = ci.ColumnName

@@ -161,9 +161,9 @@ Public NotInheritable Class ConnectionTestForm
     ''' <paramref name="connectionText">接続文字列</paramref>
     ''' <returns>True:有効な接続文字列,False:無効な接続文字列</returns>
     Private Function TestDbConnectionString(ByVal connectionText As String) As Boolean
-        Me.dbConnectionBuilder.ConnectionString = connectionText
-
         Try
+            Me.dbConnectionBuilder.ConnectionString = connectionText
+
             Select Case Me.dbKind
                 ' SqlClient strings need both a data source and an initial catalog. Other kinds
                 ' only need to be accepted by the builder.

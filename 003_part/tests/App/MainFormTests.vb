@@ -18,6 +18,7 @@ Public Class MainFormTests
     Private Const NoPostalSetting As String = "郵便番号データベースの設定はまだありません。" & vbLf & " 「基本設定」→「郵便番号データベースの設定」で行ってください。"
     Private Const Invalid As String = "接続文字列が不正です"
     Private Const CannotConnect As String = "DBに接続できません"
+    Private Const Connected As String = "DBに接続できました"
     Private Const Picker As String = "[ListPickerForm]"
     Private Const Connection As String = "[ConnectionTestForm]"
 
@@ -312,6 +313,55 @@ Public Class MainFormTests
         Assert.Equal({"サーバー名 -> データベース名 -> dbo"}, shown)
         Assert.Equal("Data Source=127.0.0.1,1;Initial Catalog=Zip", AppState.Settings.SqlYubinDatabaseConnectionString)
         Assert.Equal("Data Source=127.0.0.1,1;Initial Catalog=Zip", SavedSettings().SqlYubinDatabaseConnectionString)
+    End Sub
+
+    ' --- against the SQL Server stand-in that the test script starts ---
+
+    Private Shared Function Server(ByVal catalog As String) As String
+        Return "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQLSERVER_STUB_PORT") & ";Initial Catalog=" & catalog & ";User ID=sa;Password=x;Connect Timeout=5"
+    End Function
+
+    Private Function TestConnection(ByVal text As String) As Action(Of Form)
+        Return Sub(dialog)
+                   Find(Of TextBox)(dialog, "textBoxConnection").Text = text
+                   Find(Of Button)(dialog, "buttonTest").PerformClick()
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub ConnectionTestAndOkReachTheServer()
+        Open(Reply(DialogResult.No))
+        Dim seen = Answer(Sub() Run("MenuSetupSysDatabaseSettings_Click", Nothing, EventArgs.Empty),
+                          TestConnection(Server("master")), Reply(DialogResult.OK),
+                          TestConnection(Server("NoSuchDatabase")), Reply(DialogResult.OK),
+                          TestConnection("Data Source=127.0.0.1,1;Initial Catalog=master;Connect Timeout=1"), Reply(DialogResult.OK),
+                          EnterConnection(Server("master")))
+        Assert.Equal({Connection, Connected, Connection, CannotConnect, Connection, CannotConnect, Connection}, Messages(seen))
+        Assert.Equal(Server("master"), AppState.Settings.SqlSysDatabaseConnectionString)
+    End Sub
+
+    <Fact>
+    Public Sub SqlServerDatabaseIsCheckedOnTheServerAndBuiltThere()
+        Dim name As String = "Zip" & Guid.NewGuid().ToString("N")
+        AppState.Settings.DatabaseType = AwDatabaseType.SqlServer
+        AppState.Settings.SqlSysDatabaseConnectionString = Server("master")
+        AppState.Settings.SqlYubinDatabaseConnectionString = Server(name)
+        File.WriteAllText(AppState.CreateMaterialPath, "")
+        File.WriteAllText(AppState.CreateQueryPath, "")
+        ' The database is not on the server yet, so CanConnect fails and the start prompts.
+        Assert.Equal({Prompt}, Messages(Open(Reply(DialogResult.No))))
+        Dim target As New SqlServerDatabase(Server("master"), Server(name))
+        Try
+            ' The importer drops and makes the database, then stops at its hidden statements.
+            Dim answers = {Reply(DialogResult.OK), Reply(DialogResult.OK), Reply(DialogResult.Yes), Reply(DialogResult.OK)}
+            Assert.Equal({Connection, Connection, CreateAsk, CreateFailed}, Messages(Answer(Sub() Run("CreateDatabase"), answers)))
+            Assert.True(target.ExistsDatabase)
+            ' Now CanConnect finds it: creating again asks before overwriting.
+            answers = {Reply(DialogResult.OK), Reply(DialogResult.OK), Reply(DialogResult.Yes), Reply(DialogResult.No)}
+            Assert.Equal({Connection, Connection, CreateAsk, Overwrite}, Messages(Answer(Sub() Run("CreateDatabase"), answers)))
+        Finally
+            target.Delete()
+        End Try
     End Sub
 
     <Fact>

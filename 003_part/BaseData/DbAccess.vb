@@ -68,7 +68,7 @@ Public NotInheritable Class DbAccess
     Public Function Open() As Boolean
 
         ' Only a closed connection is opened, and an open one returns True unchanged. Any
-        ' exception is swallowed and reported only as False.
+        ' exception is reported as False, its message kept for GetErrorMessage.
         Try
             If Me.m_Connection.State = ConnectionState.Closed Then
                 Me.m_Connection.Open()

@@ -108,7 +108,7 @@ Public NotInheritable Class TableGateway
         selectCommand.CommandText = sSelectCmd
 
         'スキーマの自動取得と主キー名の推論
-        CBGetSchema()
+        If Not CBGetSchema() Then Return False
 
         'UpdateCommand・InsertコマンドDeleteコマンドの生成と設定
         CBUpdateCommandSet()
@@ -181,6 +181,11 @@ Public NotInheritable Class TableGateway
             '更新処理
             If kind = DatabaseKind.AccessDb Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
+                ' The provider runs a command on a connection with a pending transaction only when
+                ' the command carries that transaction.
+                Me.updateCommand.Transaction = tr
+                Me.insertCommand.Transaction = tr
+                Me.deleteCommand.Transaction = tr
                 adapter.Update(table)
                 tr.Commit()
             Else
@@ -201,6 +206,7 @@ Public NotInheritable Class TableGateway
             '更新処理
             If kind = DatabaseKind.AccessDb Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
+                Me.deleteCommand.Transaction = tr
                 ' Select with no filter and no sort returns only the rows in the given state.
                 ' Update then sends only those rows.
                 adapter.Update(table.Select(Nothing, Nothing, DataViewRowState.Deleted))
@@ -223,6 +229,7 @@ Public NotInheritable Class TableGateway
             '更新処理
             If kind = DatabaseKind.AccessDb Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
+                Me.updateCommand.Transaction = tr
                 adapter.Update(table.Select(Nothing, Nothing, DataViewRowState.ModifiedCurrent))
                 tr.Commit()
             Else
@@ -243,6 +250,7 @@ Public NotInheritable Class TableGateway
             '更新処理
             If kind = DatabaseKind.AccessDb Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
+                Me.insertCommand.Transaction = tr
                 adapter.Update(table.Select(Nothing, Nothing, DataViewRowState.Added))
                 tr.Commit()
             Else
@@ -345,8 +353,8 @@ Public NotInheritable Class TableGateway
         Dim innerWhere As String = String.Empty
 
         ' The key values are read after RejectChanges, so the lookup uses the key as loaded, not
-        ' an edited key. String and Guid keys are wrapped in delimiters and other types go in as
-        ' plain text.
+        ' an edited key. String, Guid and date keys are wrapped in delimiters and other types go in
+        ' as plain text.
         For Each ci As ColumnInfo In Me.columnInfos
             If ci.IsKey = True Then
                 Dim wh As String = String.Empty
@@ -357,6 +365,10 @@ Public NotInheritable Class TableGateway
                 ElseIf ci.DataType Is GetType(Guid) Then
                     wh = StringResources.la(-1317556994)
                     wf = StringResources.la(-1317557002)
+                ElseIf ci.DataType Is GetType(Date) Then
+                    ' Jet takes a date between #, and the other kinds take it quoted as a string.
+                    wh = If(kind = DatabaseKind.AccessDb, "#", StringResources.la(-1317557050))
+                    wf = wh
                 End If
                 If innerWhere <> String.Empty Then innerWhere += StringResources.la(-1317557010)
                 innerWhere += ci.ColumnName + StringResources.la(-1317557022) + wh + EscapeLiteral(row.Item(ci.ColumnName).ToString, wf) + wf
@@ -553,6 +565,10 @@ Public NotInheritable Class TableGateway
                 ElseIf ci.DataType Is GetType(Guid) Then
                     wh = StringResources.la(-1317556994)
                     wf = StringResources.la(-1317557002)
+                ElseIf ci.DataType Is GetType(Date) Then
+                    ' Jet takes a date between #, and the other kinds take it quoted as a string.
+                    wh = If(kind = DatabaseKind.AccessDb, "#", StringResources.la(-1317557050))
+                    wf = wh
                 End If
                 If innerWhere <> String.Empty Then innerWhere += StringResources.la(-1317557010)
                 ' Unlike CheckConflict, this uses the row's current key values, so a row whose key
@@ -666,7 +682,7 @@ Public NotInheritable Class TableGateway
 
 
     ''' <summary> SQL文からフィールド情報を取得 </summary>
-    Private Sub CBGetSchema()
+    Private Function CBGetSchema() As Boolean
         'スキーマテーブル作成
         Dim executeSQL As String = StringResources.la(-1317557224) + Me.tableName
         checkCommand.CommandText = executeSQL
@@ -684,8 +700,9 @@ Public NotInheritable Class TableGateway
             Me.connection.Close()
         Catch
             If Me.connection.State = ConnectionState.Open Then Me.connection.Close()
-            ' On failure, columnInfos, keyColumns and writableColumns keep their earlier values.
-            Exit Sub
+            ' On failure, columnInfos, keyColumns and writableColumns keep their earlier values, and
+            ' LoadTable stops with False.
+            Return False
         End Try
 
         ReDim Me.columnInfos(0 To rc - 1)
@@ -754,7 +771,8 @@ Public NotInheritable Class TableGateway
         ' SetWritableColumns is replaced here by the names that were actually found.
         Me.keyColumns = CType(keycolumn.ToArray(GetType(String)), String())
         Me.writableColumns = CType(editcolumn.ToArray(GetType(String)), String())
-    End Sub
+        Return True
+    End Function
     ''' <summary> 型名をDBTypeに変換 </summary>
     Private Function CBDbType(ByVal tp As Type) As DbType
         ' This converts the type's name to the DbType member of the same name. For example, Int32
@@ -785,6 +803,7 @@ Public NotInheritable Class TableGateway
 
         'DBに応じて生成するSQL文を変更
         'パラメータに更新後の値を設定
+        Me.adapter.UpdateCommand.Parameters.Clear()
         For Each ci As ColumnInfo In Me.columnInfos
             prm = ConnectionFactory.CreateParameter(kind)
             If ci.IsWritable = True Then
@@ -865,6 +884,7 @@ Public NotInheritable Class TableGateway
 
         'DBに応じて生成するSQL文を変更
         'パラメータに更新後の値を設定
+        Me.adapter.InsertCommand.Parameters.Clear()
         For Each ci As ColumnInfo In Me.columnInfos
             prm = ConnectionFactory.CreateParameter(kind)
             ' Columns that are neither key nor writable are left out of the INSERT and left to the
@@ -923,6 +943,7 @@ Public NotInheritable Class TableGateway
 
         'DBに応じて生成するSQL文を変更
         'パラメータに削除対象の値を設定
+        Me.adapter.DeleteCommand.Parameters.Clear()
         For Each ci As ColumnInfo In Me.columnInfos
             prm = ConnectionFactory.CreateParameter(kind)
             If ci.IsKey = True Then

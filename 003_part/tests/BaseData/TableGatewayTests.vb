@@ -19,9 +19,8 @@ Public Class TableGatewayTests
     Public Sub RealTableStopsAtTheHiddenSchemaQuery()
         MakeTable()
         Dim gateway As New TableGateway(DatabaseKind.SQLite, "Data Source=" & m_path, "t")
-        ' The schema query is the hidden prefix plus "t"; its failure leaves no column list, and the
-        ' command builders then walk Nothing.
-        Assert.Throws(Of NullReferenceException)(Function() gateway.LoadTable("SELECT * FROM t"))
+        ' The schema query is the hidden prefix plus "t"; its failure ends the load with False.
+        Assert.False(gateway.LoadTable("SELECT * FROM t"))
         Assert.False(gateway.AddRow({"name"}, {"b"}, True))
         Assert.True(gateway.SaveAdded())
         Assert.Equal(1L, CountRows())

@@ -79,11 +79,11 @@ Public NotInheritable Class AccessDatabase
 
 
         Try
-            Dim DATA_BASE_VERSION As String = "Microsoft Jet DB Engine 4.0"
+            Dim DATA_BASE_VERSION As DatabaseTypeEnum = DatabaseTypeEnum.dbVersion40
 
             ' Creates an encrypted Jet 4.0 file at m_DataSource. If a file already exists there,
             ' this fails and returns False.
-            ws.CreateDatabase(m_DataSource, DATA_BASE_VERSION, DatabaseTypeEnum.dbEncrypt)
+            ws.CreateDatabase(m_DataSource, LanguageConstants.dbLangJapanese, DATA_BASE_VERSION Or DatabaseTypeEnum.dbEncrypt)
 
         Catch
 
@@ -415,30 +415,32 @@ Public NotInheritable Class AccessDatabase
 
         Dim result As Boolean = True
         Dim dbengine As New DBEngine
+        Dim sourceWs As Workspace = dbengine.Workspaces(0)
+        Dim sourceDb As Database = Nothing
+        Dim ws As Workspace = dbengine.Workspaces(0)
+        Dim db As Database = Nothing
 
         Try
 
-            Dim sourceWs As Workspace = dbengine.Workspaces(0)
-            Dim sourceDb As Database = sourceWs.OpenDatabase(System.IO.Path.GetDirectoryName(filePath), Nothing, Nothing, "")
-            Dim ws As Workspace = dbengine.Workspaces(0)
-            Dim db As Database = ws.OpenDatabase(m_DataSource, Nothing, Nothing, Nothing)
+            sourceDb = sourceWs.OpenDatabase(System.IO.Path.GetDirectoryName(filePath), Nothing, Nothing, "")
+            db = ws.OpenDatabase(m_DataSource, Nothing, Nothing, Nothing)
 
             Dim source As String = "" & System.IO.Path.GetDirectoryName(filePath) & "" & System.IO.Path.GetFileName(filePath)
             Dim commandText As String = "" & tableName & "" & source
 
             db.Execute(commandText, Nothing)
 
-            ' These closes run only after Execute succeeds, and errors from them are ignored.
-            Try
-                sourceDb.Close()
-                sourceWs.Close()
-                db.Close()
-                ws.Close()
-            Catch
-            End Try
         Catch
             result = False
         Finally
+            ' These closes run on every path, and errors from them are ignored.
+            Try
+                If sourceDb IsNot Nothing Then sourceDb.Close()
+                sourceWs.Close()
+                If db IsNot Nothing Then db.Close()
+                ws.Close()
+            Catch
+            End Try
             ' Collection runs on every path so that DAO objects still alive release the files.
             System.GC.Collect()
             System.GC.WaitForPendingFinalizers()
@@ -459,12 +461,14 @@ Public NotInheritable Class AccessDatabase
         ' The writer is created before the Try, so a bad directory throws to the caller. An
         ' existing CSV is overwritten, not appended.
         Dim streamWriter As New System.IO.StreamWriter(String.Concat(outputDirectory, My.Resources.TABLE_SCHIMA_CSV_FILE), False)
+        Dim ws As Workspace = dbengine.Workspaces(0)
+        Dim db As Database = Nothing
+        Dim rs As Recordset = Nothing
 
         Try
 
-            Dim ws As Workspace = dbengine.Workspaces(0)
-            Dim db As Database = ws.OpenDatabase(m_DataSource, Nothing, Nothing, Nothing)
-            Dim rs As Recordset = db.OpenRecordset(tableName, RecordsetTypeEnum.dbOpenDynaset, RecordsetOptionEnum.dbConsistent, LockTypeEnum.dbOptimistic)
+            db = ws.OpenDatabase(m_DataSource, Nothing, Nothing, Nothing)
+            rs = db.OpenRecordset(tableName, RecordsetTypeEnum.dbOpenDynaset, RecordsetOptionEnum.dbConsistent, LockTypeEnum.dbOptimistic)
 
             streamWriter.WriteLine(String.Concat(My.Resources.TABLE_NAME, displayName, My.Resources.TABLE_SCHIMA_HEADER))
             streamWriter.WriteLine(My.Resources.COLUMN_HEADER)
@@ -491,13 +495,13 @@ Public NotInheritable Class AccessDatabase
                     Case DataTypeEnum.dbLong
                         line = String.Concat(line, My.Resources.TABLE_LONG)
                     Case DataTypeEnum.dbSingle
-                        line = String.Concat(line, My.Resources.TABLE_CURRENCY)
-                    Case DataTypeEnum.dbDouble
-                        line = String.Concat(line, My.Resources.TABLE_DATE)
-                    Case DataTypeEnum.dbCurrency
                         line = String.Concat(line, My.Resources.TABLE_SINGLE)
+                    Case DataTypeEnum.dbDouble
+                        line = String.Concat(line, My.Resources.TABLE_DOUBLE)
+                    Case DataTypeEnum.dbCurrency
+                        line = String.Concat(line, My.Resources.TABLE_CURRENCY)
                     Case DataTypeEnum.dbDate
-                        line = String.Concat(line, My.Resources.TABLE_GUID)
+                        line = String.Concat(line, My.Resources.TABLE_DATE)
                     Case DataTypeEnum.dbMemo
                         line = String.Concat(line, My.Resources.TABLE_MEMO)
                         line = String.Concat(line, My.Resources.TABLE_ATTR_FIXEDLENGTH)
@@ -508,16 +512,17 @@ Public NotInheritable Class AccessDatabase
                 End Select
                 streamWriter.WriteLine(line)
             Next
-            Try
-                streamWriter.Close()
-                rs.Close()
-                db.Close()
-                ws.Close()
-            Catch
-            End Try
         Catch
             result = False
         Finally
+            ' These closes run on every path, and errors from them are ignored.
+            Try
+                streamWriter.Close()
+                If rs IsNot Nothing Then rs.Close()
+                If db IsNot Nothing Then db.Close()
+                ws.Close()
+            Catch
+            End Try
             System.GC.Collect()
             System.GC.WaitForPendingFinalizers()
         End Try

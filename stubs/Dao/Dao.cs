@@ -22,7 +22,13 @@ namespace DAO
         dbMemo = 12,
     }
 
-    public enum DatabaseTypeEnum { dbEncrypt = 2 }
+    public enum DatabaseTypeEnum { dbEncrypt = 2, dbVersion40 = 64 }
+
+    // The locale argument of CreateDatabase: its collating order, as DAO spells it.
+    public static class LanguageConstants
+    {
+        public const string dbLangJapanese = ";LANGID=0x0411;CP=932;COUNTRY=0";
+    }
 
     public enum SynchronizeTypeEnum { dbRepImpExpChanges = 4 }
 

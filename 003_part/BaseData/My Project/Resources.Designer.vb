@@ -177,9 +177,9 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend ReadOnly Property TABLE_GUID() As String
+        Friend ReadOnly Property TABLE_DOUBLE() As String
             Get
-                Return ResourceManager.GetString("TABLE_GUID", resourceCulture)
+                Return ResourceManager.GetString("TABLE_DOUBLE", resourceCulture)
             End Get
         End Property
 

@@ -85,9 +85,9 @@ Public NotInheritable Class SqlCeDatabase
         End If
 
         Try
-            Dim engine As New SqlCeEngine(m_ConnectionString)
-            engine.CreateDatabase()
-            engine.Dispose()
+            Using engine As New SqlCeEngine(m_ConnectionString)
+                engine.CreateDatabase()
+            End Using
         Catch
             Return False
         End Try
@@ -126,10 +126,10 @@ Public NotInheritable Class SqlCeDatabase
         Try
             ' Shrink works on the file named in the connection string, and any error, such as a
             ' missing file, returns False.
-            Dim engine As New SqlCeEngine(m_ConnectionString)
+            Using engine As New SqlCeEngine(m_ConnectionString)
 
-            engine.Shrink()
-            engine.Dispose()
+                engine.Shrink()
+            End Using
 
             Return True
         Catch

@@ -21,10 +21,12 @@ Public NotInheritable Class XmlFileStore
     Public Function Save(ByVal obj As System.Object) As Boolean
         Dim fs As System.IO.FileStream = Nothing
         Try
-            ' FileMode.Create truncates an existing file at once. If Serialize then throws, False
-            ' is returned and the earlier content is already lost.
+            ' The object is serialized in memory first, so if Serialize throws, False is returned
+            ' and an existing file keeps its earlier content.
+            Dim buffer As New System.IO.MemoryStream
+            Me.xmlSerializer.Serialize(buffer, obj)
             fs = New System.IO.FileStream(Me.xmlfile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            Me.xmlSerializer.Serialize(fs, obj)
+            buffer.WriteTo(fs)
         Catch
             ' The Finally block still runs after this Return, so the stream is closed on failure
             ' too.

@@ -300,6 +300,8 @@ Public NotInheritable Class DatabaseSearcher
 
     ''' <summary>データベース名を取得する</summary>
     Public Function GetDescription() As String
+        ' A DbAccess that could not be built leaves no database name.
+        If Me._dbAccess Is Nothing Then Return String.Empty
         Return Me._dbAccess.GetDatabaseName()
     End Function
 

@@ -4,7 +4,7 @@
 Partial Public NotInheritable Class ListPickerForm
 
     Inherits System.Windows.Forms.Form
-    Private previousIndex As Integer
+    Private previousIndex As Integer = -1
     Private changeFlag As Boolean
 
     Public Sub New(ByVal title As String, ByVal dataList As String(), ByVal defaultIndex As Integer)
@@ -17,7 +17,8 @@ Partial Public NotInheritable Class ListPickerForm
         'データリストをセット
         ListBox1.Items.AddRange(dataList)
 
-        ' An index at or past the end selects nothing and leaves previousIndex at 0.
+        ' An index at or past the end selects nothing and leaves previousIndex at -1, as nothing is
+        ' selected.
         If defaultIndex < dataList.Length Then
 
             'デフォルトのインデックスを選択状態にする

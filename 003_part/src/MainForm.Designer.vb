@@ -213,7 +213,7 @@ Partial Class MainForm
     Me.buttonFromNameKana.Name = "buttonFromNameKana"
     Me.buttonFromNameKana.Size = New System.Drawing.Size(130, 23)
     Me.buttonFromNameKana.TabIndex = 15
-    Me.buttonFromNameKana.Text = "団体名(かな)から検索(&N)"
+    Me.buttonFromNameKana.Text = "団体名(かな)から検索(&K)"
     '
     'buttonFromAddressKana
     '

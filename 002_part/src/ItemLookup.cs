@@ -12,19 +12,22 @@ public sealed class ItemLookup
 	private string connectionString;
 
 	private DbAccess schema;
+	private string schemaError = String.Empty;
 	private bool ready = true;
 
 	public ItemLookup(DatabaseKind databaseKind, string settings)
 	{
 		kind = databaseKind;
 		connectionString = settings;
-		// A failure here is swallowed; whether the object is usable is decided by CheckDatabase.
+		// A failure here is kept for GetErrorMessage; whether the object is usable is decided by
+		// CheckDatabase.
 		try
 		{
 			schema = new DbAccess(kind, connectionString);
 		}
-		catch
+		catch (Exception error)
 		{
+			schemaError = error.Message;
 		}
 		ready = CheckDatabase();
 	}
@@ -221,7 +224,7 @@ public sealed class ItemLookup
 
 	public string GetErrorMessage()
 	{
-		return schema.GetErrorMessage();
+		return schema == null ? schemaError : schema.GetErrorMessage();
 	}
 
 	public bool IsReady()
@@ -299,9 +302,9 @@ public sealed class ItemLookup
 		{
 			records[row].SetShubetsu(view[row][StringTable.kp(1235700192)].ToString().Trim());
 			records[row].SetRenban(view[row][StringTable.kp(1235699734)].ToString().Trim());
-			// The trimmed address needs at least three characters, because Insert throws on a
-			// shorter one.
-			records[row].SetNumber(view[row][StringTable.kp(1235699716)].ToString().Trim().Insert(3, StringTable.kp(1235700848)));
+			// A trimmed code shorter than three characters is kept as it is, since Insert needs three.
+			string number = view[row][StringTable.kp(1235699716)].ToString().Trim();
+			records[row].SetNumber(number.Length < 3 ? number : number.Insert(3, StringTable.kp(1235700848)));
 			records[row].SetTodofuKanji(view[row][StringTable.kp(1235699722)].ToString().Trim());
 			records[row].SetShikuchosonKanji(view[row][StringTable.kp(1235699770)].ToString().Trim());
 			records[row].SetTyoikikaKanji(view[row][StringTable.kp(1235699754)].ToString().Trim());

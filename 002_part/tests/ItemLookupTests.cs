@@ -32,6 +32,16 @@ public class ItemLookupTests : IDisposable
         Assert.Equal(string.Empty, lookup.GetErrorMessage());
     }
 
+    [Fact]
+    public void ConnectionStringTheProviderRejectsIsNotReadyAndGivesItsCause()
+    {
+        const string text = "not a connection string";
+        Exception cause = Assert.ThrowsAny<Exception>(() => new DbAccess(DatabaseKind.SqlServer, text));
+        ItemLookup lookup = new ItemLookup(DatabaseKind.SqlServer, text);
+        Assert.False(lookup.IsReady());
+        Assert.Equal(cause.Message, lookup.GetErrorMessage());
+    }
+
     [Theory]
     [InlineData("prefix")]
     [InlineData("name")]

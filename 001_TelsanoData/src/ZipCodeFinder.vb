@@ -551,9 +551,10 @@ Public NotInheritable Class CandidateLookup
             ' Column names come from resources; if a named column is missing, this throws.
             results(i).Code = table.Item(i)(ResourceText.hv(174638773)).ToString.Trim
             results(i).Category = table.Item(i)(ResourceText.hv(174638727)).ToString.Trim
-            ' The trimmed value must have at least 3 characters or Insert throws. For example,
-            ' "1234567" becomes "123-4567" and "123" becomes "123-".
-            results(i).Reference = table.Item(i)(ResourceText.hv(174638729)).ToString.Trim.Insert(3, "-")
+            ' For example, "1234567" becomes "123-4567" and "123" becomes "123-". A value shorter
+            ' than 3 characters is kept as it is, since Insert needs 3.
+            Dim reference As String = table.Item(i)(ResourceText.hv(174638729)).ToString.Trim
+            results(i).Reference = If(reference.Length < 3, reference, reference.Insert(3, "-"))
             results(i).Line1 = table.Item(i)(ResourceText.hv(174638747)).ToString.Trim
             results(i).Line2 = table.Item(i)(ResourceText.hv(174638827)).ToString.Trim
             results(i).Line3 = table.Item(i)(ResourceText.hv(174638843)).ToString.Trim

@@ -126,6 +126,7 @@ public sealed class DatabaseImporter
 		results.Record(schema.Open());
 		if (0 < results.GetNegativeCount())
 		{
+			schema.Close();
 			this.OnStatus(string.Empty);
 			return false;
 		}
@@ -183,6 +184,7 @@ public sealed class DatabaseImporter
 		results.Record(schema.ExecuteCommand(sql, false));
 		if (0 < results.GetNegativeCount())
 		{
+			schema.Close();
 			this.OnStatus(string.Empty);
 			return false;
 		}

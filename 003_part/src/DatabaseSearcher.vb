@@ -389,9 +389,10 @@ Public NotInheritable Class DatabaseSearcher
             ' string.
             records(j).SetShubetsu(dv(j)(StringResources.la(-1317559789)).ToString().Trim())
             records(j).SetRenban(dv(j)(StringResources.la(-1317559803)).ToString().Trim())
-            ' The trimmed code must be at least 3 characters long or Insert throws. "1234567"
-            ' becomes "123", then the inserted string, then "4567".
-            records(j).SetNumber(dv(j)(StringResources.la(-1317559753)).ToString().Trim().Insert(3, StringResources.la(-1317558685)))
+            ' "1234567" becomes "123", then the inserted string, then "4567". A code shorter than 3
+            ' characters is kept as it is, since Insert needs 3.
+            Dim number As String = dv(j)(StringResources.la(-1317559753)).ToString().Trim()
+            records(j).SetNumber(If(number.Length < 3, number, number.Insert(3, StringResources.la(-1317558685))))
             records(j).SetTodofuKanji(dv(j)(StringResources.la(-1317559767)).ToString().Trim())
             records(j).SetShikuchosonKanji(dv(j)(StringResources.la(-1317559719)).ToString().Trim())
             records(j).SetTyoikikaKanji(dv(j)(StringResources.la(-1317559735)).ToString().Trim())

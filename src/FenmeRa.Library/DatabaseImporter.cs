@@ -67,7 +67,7 @@ public sealed class DatabaseImporter
 				this.kind = DatabaseKind.SqlServerCompact;
 				break;
 			case AwDatabaseType.JetDatabase:
-				this.kind = DatabaseKind.Jet;
+				this.kind = DatabaseKind.JetDatabase;
 				break;
 			default:
 				throw new Exception(StringTable.Get(1235699909));

@@ -94,7 +94,7 @@ public sealed class ItemLookup
 			prefix = text.Substring(0, 1);
 		}
 		DataTable table = new DataTable();
-		if (kind == DatabaseKind.Access)
+		if (kind == DatabaseKind.JetDatabase)
 		{
 			sql = StringTable.kp(1235700984) + EscapeLiteral(prefix) + StringTable.kp(1235700913);
 		}
@@ -136,7 +136,7 @@ public sealed class ItemLookup
 		}
 		string sql;
 		DataTable table = new DataTable();
-		if (kind == DatabaseKind.Access)
+		if (kind == DatabaseKind.JetDatabase)
 		{
 			sql = StringTable.kp(1235701740) + EscapeLiteral(text) + StringTable.kp(1235700913);
 		}

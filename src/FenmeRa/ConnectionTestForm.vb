@@ -167,7 +167,7 @@ Public NotInheritable Class ConnectionTestForm
             Select Case Me.dbKind
                 ' SqlClient strings need both a data source and an initial catalog. Other kinds
                 ' only need to be accepted by the builder.
-                Case DatabaseKind.SQLCLIENT
+                Case DatabaseKind.SqlServer
                     ' If the builder is not a SqlConnectionStringBuilder, DirectCast throws and
                     ' the Catch reports the string as invalid.
                     Dim builder As System.Data.SqlClient.SqlConnectionStringBuilder = DirectCast(Me.dbConnectionBuilder, System.Data.SqlClient.SqlConnectionStringBuilder)

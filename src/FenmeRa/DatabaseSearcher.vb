@@ -134,7 +134,7 @@ Public NotInheritable Class DatabaseSearcher
 
         dt = New DataTable()
         ' SQLite has its own statement, and every other kind shares the second one.
-        If Me._dbKind = DatabaseKind.SQLITE3 Then
+        If Me._dbKind = DatabaseKind.SQLite Then
             sql = StringResources.la(-1317558501) & Me.EscapeLiteral(hit) & StringResources.la(-1317558366)
         Else
             sql = StringResources.la(-1317558431) & Me.EscapeLiteral(hit) & StringResources.la(-1317558366)
@@ -184,7 +184,7 @@ Public NotInheritable Class DatabaseSearcher
 
         dt = New DataTable()
         Dim sql As String
-        If Me._dbKind = DatabaseKind.SQLITE3 Then
+        If Me._dbKind = DatabaseKind.SQLite Then
             sql = StringResources.la(-1317559281) & Me.EscapeLiteral(keymatch) & StringResources.la(-1317558366)
         Else
             sql = StringResources.la(-1317558898) & Me.EscapeLiteral(keymatch) & StringResources.la(-1317558366)

@@ -1,5 +1,5 @@
 ''' <summary>
-''' データベースの種類。別名は同じ値の種類を指す。
+''' データベースの種類。
 ''' </summary>
 Public Enum DatabaseKind
     SQLite
@@ -8,12 +8,4 @@ Public Enum DatabaseKind
     JetDatabase
     ODBC
     OleDb
-
-    SQLITE3 = SQLite
-    SQLCLIENT = SqlServer
-    SQLDb = SqlServer
-    SQLCeDb = SqlServerCompact
-    AccessDb = JetDatabase
-    Jet = JetDatabase
-    Access = JetDatabase
 End Enum

@@ -85,7 +85,7 @@ Public NotInheritable Class SQLiteProvider
         Dim ret As Boolean
         Try
             ' Compaction runs through a separate DbAccess built from the stored connection string.
-            Dim access As New DbAccess(DatabaseKind.SQLITE3, Me.connectionString)
+            Dim access As New DbAccess(DatabaseKind.SQLite, Me.connectionString)
             access.ExecuteCommand(StringResources.la(-1317558058), True)
             ret = True
         Catch

@@ -179,7 +179,7 @@ Public NotInheritable Class TableGateway
         Try
             Me.connection.Open()
             '更新処理
-            If kind = DatabaseKind.AccessDb Then
+            If kind = DatabaseKind.JetDatabase Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
                 ' The provider runs a command on a connection with a pending transaction only when
                 ' the command carries that transaction.
@@ -204,7 +204,7 @@ Public NotInheritable Class TableGateway
         Try
             Me.connection.Open()
             '更新処理
-            If kind = DatabaseKind.AccessDb Then
+            If kind = DatabaseKind.JetDatabase Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
                 Me.deleteCommand.Transaction = tr
                 ' Select with no filter and no sort returns only the rows in the given state.
@@ -227,7 +227,7 @@ Public NotInheritable Class TableGateway
         Try
             Me.connection.Open()
             '更新処理
-            If kind = DatabaseKind.AccessDb Then
+            If kind = DatabaseKind.JetDatabase Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
                 Me.updateCommand.Transaction = tr
                 adapter.Update(table.Select(Nothing, Nothing, DataViewRowState.ModifiedCurrent))
@@ -248,7 +248,7 @@ Public NotInheritable Class TableGateway
         Try
             Me.connection.Open()
             '更新処理
-            If kind = DatabaseKind.AccessDb Then
+            If kind = DatabaseKind.JetDatabase Then
                 Dim tr As Common.DbTransaction = Me.connection.BeginTransaction
                 Me.insertCommand.Transaction = tr
                 adapter.Update(table.Select(Nothing, Nothing, DataViewRowState.Added))
@@ -367,7 +367,7 @@ Public NotInheritable Class TableGateway
                     wf = StringResources.la(-1317557002)
                 ElseIf ci.DataType Is GetType(Date) Then
                     ' Jet takes a date between #, and the other kinds take it quoted as a string.
-                    wh = If(kind = DatabaseKind.AccessDb, "#", StringResources.la(-1317557050))
+                    wh = If(kind = DatabaseKind.JetDatabase, "#", StringResources.la(-1317557050))
                     wf = wh
                 End If
                 If innerWhere <> String.Empty Then innerWhere += StringResources.la(-1317557010)
@@ -567,7 +567,7 @@ Public NotInheritable Class TableGateway
                     wf = StringResources.la(-1317557002)
                 ElseIf ci.DataType Is GetType(Date) Then
                     ' Jet takes a date between #, and the other kinds take it quoted as a string.
-                    wh = If(kind = DatabaseKind.AccessDb, "#", StringResources.la(-1317557050))
+                    wh = If(kind = DatabaseKind.JetDatabase, "#", StringResources.la(-1317557050))
                     wf = wh
                 End If
                 If innerWhere <> String.Empty Then innerWhere += StringResources.la(-1317557010)
@@ -836,7 +836,7 @@ Public NotInheritable Class TableGateway
             Dim prs As String = String.Empty
             Dim prd As String = String.Empty
             Select Case kind
-                Case DatabaseKind.AccessDb, DatabaseKind.SQLDb, DatabaseKind.SQLCeDb
+                Case DatabaseKind.JetDatabase, DatabaseKind.SqlServer, DatabaseKind.SqlServerCompact
                     prs = StringResources.la(-1317557152) + ci.ColumnName
                     prd = StringResources.la(-1317556841) + ci.ColumnName
                 ' ODBC and OleDb placeholders are positional. The parameters above were added as
@@ -905,7 +905,7 @@ Public NotInheritable Class TableGateway
             '生成するコマンドをDBの種類により変える
             Dim prs As String = String.Empty
             Select Case kind
-                Case DatabaseKind.AccessDb, DatabaseKind.SQLDb, DatabaseKind.SQLCeDb
+                Case DatabaseKind.JetDatabase, DatabaseKind.SqlServer, DatabaseKind.SqlServerCompact
                     prs = StringResources.la(-1317556749) + ci.ColumnName
                 Case DatabaseKind.ODBC, DatabaseKind.OleDb
                     prs = StringResources.la(-1317556850)
@@ -963,7 +963,7 @@ Public NotInheritable Class TableGateway
             '生成するコマンドをDBの種類により変える
             Dim prs As String = String.Empty
             Select Case kind
-                Case DatabaseKind.AccessDb, DatabaseKind.SQLDb, DatabaseKind.SQLCeDb
+                Case DatabaseKind.JetDatabase, DatabaseKind.SqlServer, DatabaseKind.SqlServerCompact
                     prs = StringResources.la(-1317556749) + ci.ColumnName
                 Case DatabaseKind.ODBC, DatabaseKind.OleDb
                     prs = StringResources.la(-1317556850)

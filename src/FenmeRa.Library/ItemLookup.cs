@@ -50,10 +50,10 @@ public sealed class ItemLookup
 			return null;
 		}
 		// Two table strings are removed from the code before it is put into the query.
-		code = code.Replace(StringTable.kp(1235700848), String.Empty);
-		code = code.Replace(StringTable.kp(1235700856), String.Empty);
+		code = code.Replace(StringTable.Get(1235700848), String.Empty);
+		code = code.Replace(StringTable.Get(1235700856), String.Empty);
 		DataTable table = new DataTable();
-		string sql = StringTable.kp(1235700833) + EscapeLiteral(code) + StringTable.kp(1235700913);
+		string sql = StringTable.Get(1235700833) + EscapeLiteral(code) + StringTable.Get(1235700913);
 		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		return ToRecords(view, limit);
@@ -83,7 +83,7 @@ public sealed class ItemLookup
 		{
             string character;
             character = text.Substring(index, 1);
-            if (character == StringTable.kp(1235700956) || character == StringTable.kp(1235700933) || character == StringTable.kp(1235700942) || character == StringTable.kp(1235700983))
+            if (character == StringTable.Get(1235700956) || character == StringTable.Get(1235700933) || character == StringTable.Get(1235700942) || character == StringTable.Get(1235700983))
 			{
 				prefix = text.Substring(0, index + 1);
 			}
@@ -96,11 +96,11 @@ public sealed class ItemLookup
 		DataTable table = new DataTable();
 		if (kind == DatabaseKind.JetDatabase)
 		{
-			sql = StringTable.kp(1235700984) + EscapeLiteral(prefix) + StringTable.kp(1235700913);
+			sql = StringTable.Get(1235700984) + EscapeLiteral(prefix) + StringTable.Get(1235700913);
 		}
 		else
 		{
-			sql = StringTable.kp(1235701618) + EscapeLiteral(prefix) + StringTable.kp(1235700913);
+			sql = StringTable.Get(1235701618) + EscapeLiteral(prefix) + StringTable.Get(1235700913);
 		}
 		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
@@ -109,7 +109,7 @@ public sealed class ItemLookup
 		// filtered on the first character and may be empty.
 		for (int length = text.Length; 0 < length; length--)
 		{
-			view.RowFilter = StringTable.kp(1235701704) + text.Substring(0, length) + StringTable.kp(1235701755);
+			view.RowFilter = StringTable.Get(1235701704) + text.Substring(0, length) + StringTable.Get(1235701755);
 			if (0 < view.Count)
 			{
 				break;
@@ -138,16 +138,16 @@ public sealed class ItemLookup
 		DataTable table = new DataTable();
 		if (kind == DatabaseKind.JetDatabase)
 		{
-			sql = StringTable.kp(1235701740) + EscapeLiteral(text) + StringTable.kp(1235700913);
+			sql = StringTable.Get(1235701740) + EscapeLiteral(text) + StringTable.Get(1235700913);
 		}
 		else
 		{
-			sql = StringTable.kp(1235701357) + EscapeLiteral(text) + StringTable.kp(1235700913);
+			sql = StringTable.Get(1235701357) + EscapeLiteral(text) + StringTable.Get(1235700913);
 		}
 		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		// The query result is narrowed again in memory by the same text.
-		view.RowFilter = StringTable.kp(1235701474) + text + StringTable.kp(1235701755);
+		view.RowFilter = StringTable.Get(1235701474) + text + StringTable.Get(1235701755);
 		return ToRecords(view, limit);
 	}
 
@@ -168,10 +168,10 @@ public sealed class ItemLookup
 			return null;
 		}
 		DataTable table = new DataTable();
-		string sql = StringTable.kp(1235699998) + EscapeLiteral(text) + StringTable.kp(1235700913);
+		string sql = StringTable.Get(1235699998) + EscapeLiteral(text) + StringTable.Get(1235700913);
 		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
-		view.RowFilter = StringTable.kp(1235700008) + text + StringTable.kp(1235701755);
+		view.RowFilter = StringTable.Get(1235700008) + text + StringTable.Get(1235701755);
 		return ToRecords(view, limit);
 	}
 
@@ -192,10 +192,10 @@ public sealed class ItemLookup
 			return null;
 		}
 		DataTable table = new DataTable();
-		string sql = StringTable.kp(1235700039) + EscapeLiteral(text) + StringTable.kp(1235700913);
+		string sql = StringTable.Get(1235700039) + EscapeLiteral(text) + StringTable.Get(1235700913);
 		schema.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
-		view.RowFilter = StringTable.kp(1235700114) + text + StringTable.kp(1235701755);
+		view.RowFilter = StringTable.Get(1235700114) + text + StringTable.Get(1235701755);
 		return ToRecords(view, limit);
 	}
 
@@ -248,19 +248,19 @@ public sealed class ItemLookup
 			try
 			{
 				DataTable table = new DataTable();
-				string sql = StringTable.kp(1235700106);
+				string sql = StringTable.Get(1235700106);
 				DbAccess builder = new DbAccess(kind, connectionString);
 				if (!builder.FillDataTable(table, sql, true))
 				{
 					result = false;
 				}
-				string first = table.Rows[0][StringTable.kp(1235700141)].ToString();
-				if (first != StringTable.kp(1235700188))
+				string first = table.Rows[0][StringTable.Get(1235700141)].ToString();
+				if (first != StringTable.Get(1235700188))
 				{
 					result = false;
 				}
-				string second = table.Rows[0][StringTable.kp(1235700162)].ToString();
-				if (second != StringTable.kp(1235700220))
+				string second = table.Rows[0][StringTable.Get(1235700162)].ToString();
+				if (second != StringTable.Get(1235700220))
 				{
 					result = false;
 				}
@@ -300,21 +300,21 @@ public sealed class ItemLookup
 		}
 		for (int row = 0; row < count; row += 1)
 		{
-			records[row].SetShubetsu(view[row][StringTable.kp(1235700192)].ToString().Trim());
-			records[row].SetRenban(view[row][StringTable.kp(1235699734)].ToString().Trim());
+			records[row].SetShubetsu(view[row][StringTable.Get(1235700192)].ToString().Trim());
+			records[row].SetRenban(view[row][StringTable.Get(1235699734)].ToString().Trim());
 			// A trimmed code shorter than three characters is kept as it is, since Insert needs three.
-			string number = view[row][StringTable.kp(1235699716)].ToString().Trim();
-			records[row].SetNumber(number.Length < 3 ? number : number.Insert(3, StringTable.kp(1235700848)));
-			records[row].SetTodofuKanji(view[row][StringTable.kp(1235699722)].ToString().Trim());
-			records[row].SetShikuchosonKanji(view[row][StringTable.kp(1235699770)].ToString().Trim());
-			records[row].SetTyoikikaKanji(view[row][StringTable.kp(1235699754)].ToString().Trim());
-			records[row].SetBiruKanji(view[row][StringTable.kp(1235699802)].ToString().Trim());
-			records[row].SetTodofuKana(view[row][StringTable.kp(1235699786)].ToString().Trim());
-			records[row].SetShikuchosonKana(view[row][StringTable.kp(1235699835)].ToString().Trim());
-			records[row].SetTyoikikaKana(view[row][StringTable.kp(1235699860)].ToString().Trim());
-			records[row].SetBiruKana(view[row][StringTable.kp(1235699845)].ToString().Trim());
-			records[row].SetShinjikicho(view[row][StringTable.kp(1235699894)].ToString().Trim());
-			records[row].SetShinjikichoKana(view[row][StringTable.kp(1235699877)].ToString().Trim());
+			string number = view[row][StringTable.Get(1235699716)].ToString().Trim();
+			records[row].SetNumber(number.Length < 3 ? number : number.Insert(3, StringTable.Get(1235700848)));
+			records[row].SetTodofuKanji(view[row][StringTable.Get(1235699722)].ToString().Trim());
+			records[row].SetShikuchosonKanji(view[row][StringTable.Get(1235699770)].ToString().Trim());
+			records[row].SetTyoikikaKanji(view[row][StringTable.Get(1235699754)].ToString().Trim());
+			records[row].SetBiruKanji(view[row][StringTable.Get(1235699802)].ToString().Trim());
+			records[row].SetTodofuKana(view[row][StringTable.Get(1235699786)].ToString().Trim());
+			records[row].SetShikuchosonKana(view[row][StringTable.Get(1235699835)].ToString().Trim());
+			records[row].SetTyoikikaKana(view[row][StringTable.Get(1235699860)].ToString().Trim());
+			records[row].SetBiruKana(view[row][StringTable.Get(1235699845)].ToString().Trim());
+			records[row].SetShinjikicho(view[row][StringTable.Get(1235699894)].ToString().Trim());
+			records[row].SetShinjikichoKana(view[row][StringTable.Get(1235699877)].ToString().Trim());
 		}
 		return records;
 	}
@@ -325,10 +325,10 @@ public sealed class ItemLookup
 	private string RemoveSymbols(string value)
 	{
 		string text = value;
-		text = text.Replace(StringTable.kp(1235705374), String.Empty);
-		text = text.Replace(StringTable.kp(1235705350), String.Empty);
-		text = text.Replace(StringTable.kp(1235699925), String.Empty);
-		text = text.Replace(StringTable.kp(1235699933), String.Empty);
+		text = text.Replace(StringTable.Get(1235705374), String.Empty);
+		text = text.Replace(StringTable.Get(1235705350), String.Empty);
+		text = text.Replace(StringTable.Get(1235699925), String.Empty);
+		text = text.Replace(StringTable.Get(1235699933), String.Empty);
 		return text;
 	}
 

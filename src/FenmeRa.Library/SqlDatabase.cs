@@ -31,7 +31,7 @@ public sealed class SqlDatabase : DatabaseHandle
 		}
 		catch
 		{
-			string message = StringTable.kp(1235705649);
+			string message = StringTable.Get(1235705649);
 			throw new Exception(message);
 		}
 	}
@@ -53,7 +53,7 @@ public sealed class SqlDatabase : DatabaseHandle
 	public override bool DatabaseExists()
 	{
 		bool result = false;
-		string sql = StringTable.kp(1235698671) + databaseConnection.Database + StringTable.kp(1235703560);
+		string sql = StringTable.Get(1235698671) + databaseConnection.Database + StringTable.Get(1235703560);
 		SqlCommand command = new SqlCommand(sql, masterConnection);
 		try
 		{
@@ -87,7 +87,7 @@ public sealed class SqlDatabase : DatabaseHandle
     public override bool CreateDatabase()
 	{
 		bool result = true;
-		string sql = StringTable.kp(1235698213) + databaseConnection.Database;
+		string sql = StringTable.Get(1235698213) + databaseConnection.Database;
 		SqlCommand command = new SqlCommand(sql, masterConnection);
 		try
 		{
@@ -114,7 +114,7 @@ public sealed class SqlDatabase : DatabaseHandle
 		// Pooled connections can keep sessions on the database, so they are released before the
 		// drop.
 		SqlConnection.ClearAllPools();
-		string sql = StringTable.kp(1235698268) + databaseConnection.Database;
+		string sql = StringTable.Get(1235698268) + databaseConnection.Database;
 		SqlCommand command = new SqlCommand(sql, masterConnection);
 		try
 		{
@@ -138,7 +138,7 @@ public sealed class SqlDatabase : DatabaseHandle
 	public override bool DetachDatabase()
 	{
 		bool result = true;
-		string sql = StringTable.kp(1235698249) + databaseConnection.Database + StringTable.kp(1235700587);
+		string sql = StringTable.Get(1235698249) + databaseConnection.Database + StringTable.Get(1235700587);
 		SqlCommand command = new SqlCommand(sql, masterConnection);
 		try
 		{

@@ -2,17 +2,12 @@ using System;
 
 /// <summary>
 /// Hidden-string table. This class only lets the code build and run: it decodes nothing and
-/// returns String.Empty for every number, under both of its names.
+/// returns String.Empty for every number.
 /// </summary>
 public static class StringTable
 {
 	public static string Get(int id)
 	{
 		return String.Empty;
-	}
-
-	public static string kp(int id)
-	{
-		return Get(id);
 	}
 }

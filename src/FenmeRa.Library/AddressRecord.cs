@@ -3,23 +3,23 @@ using System;
 /// <summary>
 /// Holds one result row. Every field starts empty, so a record that was never filled returns empty
 /// strings. Setters store values as given; ItemLookup.ToRecords does the trimming and the insert
-/// into the address.
+/// into the number.
 /// </summary>
 public sealed class AddressRecord
 {
-	private string code = String.Empty;
-	private string name = String.Empty;
-	private string address = String.Empty;
-	private string city = String.Empty;
-	private string region = String.Empty;
-	private string postalCode = String.Empty;
-	private string phone = String.Empty;
-	private string fax = String.Empty;
-	private string email = String.Empty;
-	private string website = String.Empty;
-	private string notes = String.Empty;
-	private string status = String.Empty;
-	private string reference = String.Empty;
+	private string shubetsu = String.Empty;
+	private string renban = String.Empty;
+	private string number = String.Empty;
+	private string todofuKanji = String.Empty;
+	private string shikuchosonKanji = String.Empty;
+	private string tyoikikaKanji = String.Empty;
+	private string biruKanji = String.Empty;
+	private string todofuKana = String.Empty;
+	private string shikuchosonKana = String.Empty;
+	private string tyoikikaKana = String.Empty;
+	private string biruKana = String.Empty;
+	private string shinjikicho = String.Empty;
+	private string shinjikichoKana = String.Empty;
 
 	public AddressRecord()
 	{
@@ -27,131 +27,131 @@ public sealed class AddressRecord
 
 	public string GetShubetsu()
 	{
-		return code;
+		return shubetsu;
 	}
 
 	public void SetShubetsu(string value)
 	{
-		code = value;
+		shubetsu = value;
 	}
 
 	public string GetRenban()
 	{
-		return name;
+		return renban;
 	}
 
 	public void SetRenban(string value)
 	{
-		name = value;
+		renban = value;
 	}
 
 	public string GetNumber()
 	{
-		return address;
+		return number;
 	}
 
 	public void SetNumber(string value)
 	{
-		address = value;
+		number = value;
 	}
 
 	public string GetTodofuKanji()
 	{
-		return city;
+		return todofuKanji;
 	}
 
 	public void SetTodofuKanji(string value)
 	{
-		city = value;
+		todofuKanji = value;
 	}
 
 	public string GetShikuchosonKanji()
 	{
-		return region;
+		return shikuchosonKanji;
 	}
 
 	public void SetShikuchosonKanji(string value)
 	{
-		region = value;
+		shikuchosonKanji = value;
 	}
 
 	public string GetTyoikikaKanji()
 	{
-		return postalCode;
+		return tyoikikaKanji;
 	}
 
 	public void SetTyoikikaKanji(string value)
 	{
-		postalCode = value;
+		tyoikikaKanji = value;
 	}
 
 	public string GetBiruKanji()
 	{
-		return phone;
+		return biruKanji;
 	}
 
 	public void SetBiruKanji(string value)
 	{
-		phone = value;
+		biruKanji = value;
 	}
 
 	public string GetTodofuKana()
 	{
-		return fax;
+		return todofuKana;
 	}
 
 	public void SetTodofuKana(string value)
 	{
-		fax = value;
+		todofuKana = value;
 	}
 
 	public string GetShikuchosonKana()
 	{
-		return email;
+		return shikuchosonKana;
 	}
 
 	public void SetShikuchosonKana(string value)
 	{
-		email = value;
+		shikuchosonKana = value;
 	}
 
 	public string GetTyoikikaKana()
 	{
-		return website;
+		return tyoikikaKana;
 	}
 
 	public void SetTyoikikaKana(string value)
 	{
-		website = value;
+		tyoikikaKana = value;
 	}
 
 	public string GetBiruKana()
 	{
-		return notes;
+		return biruKana;
 	}
 
 	public void SetBiruKana(string value)
 	{
-		notes = value;
+		biruKana = value;
 	}
 
 	public string GetShinjikicho()
 	{
-		return status;
+		return shinjikicho;
 	}
 
 	public void SetShinjikicho(string value)
 	{
-		status = value;
+		shinjikicho = value;
 	}
 
 	public string GetShinjikichoKana()
 	{
-		return reference;
+		return shinjikichoKana;
 	}
 
 	public void SetShinjikichoKana(string value)
 	{
-		reference = value;
+		shinjikichoKana = value;
 	}
 }

@@ -45,16 +45,16 @@ Public NotInheritable Class DatabaseSearcher
     ''' <summary>検索</summary>
     ''' <param name="keyword">キーワード</param>
     ''' <returns>郵便番号の一覧</returns>
-    Public Function SearchByName(ByVal keyword As String) As AddressRecord()
+    Public Function SearchByNumber(ByVal keyword As String) As AddressRecord()
         ' A limit of 0 means no limit, since ReadResult caps only when the limit is positive.
-        Return Me.SearchByName(keyword, 0)
+        Return Me.SearchByNumber(keyword, 0)
     End Function
 
     ''' <summary>検索</summary>
     ''' <param name="keyword">キーワード</param>
     ''' <param name="maxLimit">検索結果取得上限</param>
     ''' <returns>郵便番号の一覧</returns>
-    Public Function SearchByName(ByVal keyword As String, ByVal maxLimit As Integer) As AddressRecord()
+    Public Function SearchByNumber(ByVal keyword As String, ByVal maxLimit As Integer) As AddressRecord()
         Dim dt As DataTable
         Dim dvResult As DataView
         ' keyword must not be Nothing, because Trim runs before the availability check. Every
@@ -98,7 +98,7 @@ Public NotInheritable Class DatabaseSearcher
     ''' <param name="maxLimit">検索結果取得上限</param>
     ''' <returns>郵便番号の一覧</returns>
     Public Function FindByPrefix(ByVal keyword As String, ByVal maxLimit As Integer) As AddressRecord()
-        ' Unlike SearchByName, this and the other searches strip the four strings listed in
+        ' Unlike SearchByNumber, this and the other searches strip the four strings listed in
         ' RemoveMarks.
         Dim keymatch As String = Me.RemoveMarks(keyword.Trim())
         Dim dt As DataTable
@@ -327,7 +327,7 @@ Public NotInheritable Class DatabaseSearcher
 
                 'テーブルからDBの種類を取得
                 Dim dtInformation As New DataTable()
-                Dim kani As String
+                Dim firstValue As String
                 Dim sql As String = StringResources.la(-1317559639)
 
                 access = New DbAccess(Me._dbKind, Me._connection)
@@ -339,13 +339,13 @@ Public NotInheritable Class DatabaseSearcher
 
                 ' Both columns of the first row must equal fixed values, or the database is
                 ' treated as unusable.
-                kani = dtInformation.Rows(0)(StringResources.la(-1317559602)).ToString()
-                If kani <> StringResources.la(-1317559553) Then
+                firstValue = dtInformation.Rows(0)(StringResources.la(-1317559602)).ToString()
+                If firstValue <> StringResources.la(-1317559553) Then
                     ret = False
                 End If
 
-                Dim tti As String = dtInformation.Rows(0)(StringResources.la(-1317559567)).ToString()
-                If tti <> StringResources.la(-1317559777) Then
+                Dim secondValue As String = dtInformation.Rows(0)(StringResources.la(-1317559567)).ToString()
+                If secondValue <> StringResources.la(-1317559777) Then
                     ret = False
                 End If
 

@@ -853,7 +853,7 @@ Public NotInheritable Class MainForm
     Cursor.Current = Cursors.WaitCursor
     ' Unlike the other searches, the text is passed untrimmed; Trim is used only in the empty
     ' check.
-    addressList = _YubinAccess.SearchByName(Me.textNumber.Text)
+    addressList = _YubinAccess.SearchByNumber(Me.textNumber.Text)
     ShowAddressList(addressList, False)
     Cursor.Current = Cursors.Default
   End Sub

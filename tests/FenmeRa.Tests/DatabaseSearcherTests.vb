@@ -22,7 +22,7 @@ Public Class DatabaseSearcherTests
             ' The check reads hidden strings (its SQL and the values it wants), so no database passes.
             Dim searcher As New DatabaseSearcher(DatabaseKind.SQLite, If(withFile, "Data Source=" & file, "  "))
             Assert.False(searcher.IsReady())
-            Assert.Null(searcher.SearchByName("1000005"))
+            Assert.Null(searcher.SearchByNumber("1000005"))
             ' The other searches strip their marks, hidden (empty) strings, before the readiness
             ' check, and String.Replace refuses an empty string.
             Assert.Throws(Of ArgumentException)(Function() searcher.FindByPrefix("東京都"))
@@ -38,10 +38,10 @@ Public Class DatabaseSearcherTests
     Public Sub ReadySearchByNameGivesNothingForABlankTermAndStopsAtItsHiddenMarks()
         Dim searcher As New DatabaseSearcher(DatabaseKind.SQLite, String.Empty)
         GetType(DatabaseSearcher).GetField("_isAvailable", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(searcher, True)
-        Assert.Null(searcher.SearchByName("   "))
+        Assert.Null(searcher.SearchByNumber("   "))
         ' Readiness can't be had with hidden strings: set here, it lets a term reach the marks it
         ' strips, hidden (empty) strings that String.Replace refuses.
-        Assert.Throws(Of ArgumentException)(Function() searcher.SearchByName("1000005"))
+        Assert.Throws(Of ArgumentException)(Function() searcher.SearchByNumber("1000005"))
     End Sub
 
 End Class

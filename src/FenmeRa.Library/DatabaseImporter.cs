@@ -38,19 +38,19 @@ public sealed class DatabaseImporter
 
 	private AwDatabaseType databaseType;
 
-	private string serverName = string.Empty;
+	private string systemConnectionString = string.Empty;
 
-	private string databaseName = string.Empty;
+	private string connectionString = string.Empty;
 
 	private string areaFilePath = string.Empty;
 
 	private string officeFilePath = string.Empty;
 
-	public DatabaseImporter(AwDatabaseType databaseType, string serverName, string databaseName, string areaFilePath, string officeFilePath)
+	public DatabaseImporter(AwDatabaseType databaseType, string systemConnectionString, string connectionString, string areaFilePath, string officeFilePath)
 	{
 		this.databaseType = databaseType;
-		this.serverName = serverName;
-		this.databaseName = databaseName;
+		this.systemConnectionString = systemConnectionString;
+		this.connectionString = connectionString;
 		this.areaFilePath = areaFilePath;
 		this.officeFilePath = officeFilePath;
 		// Only these four types map to a DatabaseKind; any other value throws here, so
@@ -84,17 +84,17 @@ public sealed class DatabaseImporter
 		this.OnStatus(StringTable.Get(1235700510));
 		try
 		{
-			// SqlServer needs the server name; the other types are created from the type and
-			// database name alone.
+			// SqlServer needs the system connection string; the other types are created from the type
+			// and connection string alone.
 			switch (this.databaseType)
 			{
 				case AwDatabaseType.SqlServer:
-					database = ConnectionFactory.CreateProvider(this.serverName, this.databaseName);
+					database = ConnectionFactory.CreateProvider(this.systemConnectionString, this.connectionString);
 					break;
 				case AwDatabaseType.SQLite:
 				case AwDatabaseType.SqlServerCompact:
 				case AwDatabaseType.JetDatabase:
-					database = ConnectionFactory.CreateProvider(this.kind, this.databaseName);
+					database = ConnectionFactory.CreateProvider(this.kind, this.connectionString);
 					break;
 			}
 		}
@@ -122,7 +122,7 @@ public sealed class DatabaseImporter
 			results.Record(database.Create());
 		}
 
-		schema = new DbAccess(this.kind, this.databaseName);
+		schema = new DbAccess(this.kind, this.connectionString);
 		results.Record(schema.Open());
 		if (0 < results.GetNegativeCount())
 		{
@@ -276,7 +276,7 @@ public sealed class DatabaseImporter
 
 		try
 		{
-			TableGateway writer = new TableGateway(this.kind, this.databaseName, StringTable.Get(1235697956));
+			TableGateway writer = new TableGateway(this.kind, this.connectionString, StringTable.Get(1235697956));
 			writer.LoadTable(StringTable.Get(1235697961));
 			reader = new StreamReader(path, Encoding.GetEncoding(932));
 			// An empty file leaves line null, so the first Split throws and the method returns
@@ -476,7 +476,7 @@ public sealed class DatabaseImporter
 
 		try
 		{
-			TableGateway writer = new TableGateway(this.kind, this.databaseName, StringTable.Get(1235697956));
+			TableGateway writer = new TableGateway(this.kind, this.connectionString, StringTable.Get(1235697956));
 			writer.LoadTable(StringTable.Get(1235697961));
 			reader = new StreamReader(path, Encoding.GetEncoding(932));
 			while (0 <= reader.Peek())

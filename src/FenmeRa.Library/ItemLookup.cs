@@ -11,8 +11,8 @@ public sealed class ItemLookup
 	private DatabaseKind kind;
 	private string connectionString;
 
-	private DbAccess schema;
-	private string schemaError = String.Empty;
+	private DbAccess dbAccess;
+	private string accessError = String.Empty;
 	private bool ready = true;
 
 	public ItemLookup(DatabaseKind databaseKind, string settings)
@@ -23,11 +23,11 @@ public sealed class ItemLookup
 		// CheckDatabase.
 		try
 		{
-			schema = new DbAccess(kind, connectionString);
+			dbAccess = new DbAccess(kind, connectionString);
 		}
 		catch (Exception error)
 		{
-			schemaError = error.Message;
+			accessError = error.Message;
 		}
 		ready = CheckDatabase();
 	}
@@ -54,7 +54,7 @@ public sealed class ItemLookup
 		code = code.Replace(StringTable.Get(1235700856), String.Empty);
 		DataTable table = new DataTable();
 		string sql = StringTable.Get(1235700833) + EscapeLiteral(code) + StringTable.Get(1235700913);
-		schema.FillDataTable(table, sql, true);
+		dbAccess.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		return ToRecords(view, limit);
 	}
@@ -102,7 +102,7 @@ public sealed class ItemLookup
 		{
 			sql = StringTable.Get(1235701618) + EscapeLiteral(prefix) + StringTable.Get(1235700913);
 		}
-		schema.FillDataTable(table, sql, true);
+		dbAccess.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		// Tries leading parts of text from longest to shortest and keeps the first filter that
 		// leaves a row. For "ABCD" that is ABCD, ABC, AB, then A. If none matches, the view stays
@@ -144,7 +144,7 @@ public sealed class ItemLookup
 		{
 			sql = StringTable.Get(1235701357) + EscapeLiteral(text) + StringTable.Get(1235700913);
 		}
-		schema.FillDataTable(table, sql, true);
+		dbAccess.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		// The query result is narrowed again in memory by the same text.
 		view.RowFilter = StringTable.Get(1235701474) + text + StringTable.Get(1235701755);
@@ -169,7 +169,7 @@ public sealed class ItemLookup
 		}
 		DataTable table = new DataTable();
 		string sql = StringTable.Get(1235699998) + EscapeLiteral(text) + StringTable.Get(1235700913);
-		schema.FillDataTable(table, sql, true);
+		dbAccess.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		view.RowFilter = StringTable.Get(1235700008) + text + StringTable.Get(1235701755);
 		return ToRecords(view, limit);
@@ -193,7 +193,7 @@ public sealed class ItemLookup
 		}
 		DataTable table = new DataTable();
 		string sql = StringTable.Get(1235700039) + EscapeLiteral(text) + StringTable.Get(1235700913);
-		schema.FillDataTable(table, sql, true);
+		dbAccess.FillDataTable(table, sql, true);
 		DataView view = table.DefaultView;
 		view.RowFilter = StringTable.Get(1235700114) + text + StringTable.Get(1235701755);
 		return ToRecords(view, limit);
@@ -224,7 +224,7 @@ public sealed class ItemLookup
 
 	public string GetErrorMessage()
 	{
-		return schema == null ? schemaError : schema.GetErrorMessage();
+		return dbAccess == null ? accessError : dbAccess.GetErrorMessage();
 	}
 
 	public bool IsReady()
@@ -249,8 +249,8 @@ public sealed class ItemLookup
 			{
 				DataTable table = new DataTable();
 				string sql = StringTable.Get(1235700106);
-				DbAccess builder = new DbAccess(kind, connectionString);
-				if (!builder.FillDataTable(table, sql, true))
+				DbAccess access = new DbAccess(kind, connectionString);
+				if (!access.FillDataTable(table, sql, true))
 				{
 					result = false;
 				}

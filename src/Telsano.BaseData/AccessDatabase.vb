@@ -127,9 +127,9 @@ Public NotInheritable Class AccessDatabase
 
         Dim result As Boolean = True
         Dim dbengine As New DBEngine
-        Dim ws As String = System.IO.Path.GetDirectoryName(m_DataSource)
-        Dim tempdb As String = String.Concat(ws, My.Resources.BACKSLUSH, System.Guid.NewGuid.ToString, My.Resources.MDBEXTENSION)
-        Dim newtempdb As String = String.Concat(ws, My.Resources.BACKSLUSH, System.Guid.NewGuid.ToString, My.Resources.MDBEXTENSION)
+        Dim directory As String = System.IO.Path.GetDirectoryName(m_DataSource)
+        Dim tempdb As String = String.Concat(directory, My.Resources.BACKSLUSH, System.Guid.NewGuid.ToString, My.Resources.MDBEXTENSION)
+        Dim newtempdb As String = String.Concat(directory, My.Resources.BACKSLUSH, System.Guid.NewGuid.ToString, My.Resources.MDBEXTENSION)
 
         ' This copy is outside the Try, so a missing or locked source throws to the caller instead
         ' of returning False.

@@ -23,7 +23,7 @@ Public NotInheritable Class DbAccess
     ''' </summary>
     Private m_Adapter As DbDataAdapter
 
-    Private m_DatabaseName As String
+    Private m_ConnectionString As String
 
     ''' <summary>
     ''' 最後に失敗した処理のエラーメッセージ
@@ -35,17 +35,17 @@ Public NotInheritable Class DbAccess
     ''' <summary>
     ''' コンストラクタ
     ''' </summary>
-    ''' <param name="dataSource">データソース</param>
+    ''' <param name="kind">データベースの種類</param>
     ''' <param name="connectionString">接続文字列</param>
-    Public Sub New(ByVal dataSource As DatabaseKind, ByVal connectionString As String)
+    Public Sub New(ByVal kind As DatabaseKind, ByVal connectionString As String)
 
         ' Connection, command and adapter are all created from the same kind, so one instance
         ' talks to one provider only.
-        Me.m_Connection = ConnectionFactory.CreateConnection(dataSource)
-        Me.m_Command = ConnectionFactory.CreateCommand(dataSource)
-        Me.m_Adapter = ConnectionFactory.CreateDataAdapter(dataSource)
-        Me.m_DatabaseName = connectionString
-        Me.m_Connection.ConnectionString = Me.m_DatabaseName
+        Me.m_Connection = ConnectionFactory.CreateConnection(kind)
+        Me.m_Command = ConnectionFactory.CreateCommand(kind)
+        Me.m_Adapter = ConnectionFactory.CreateDataAdapter(kind)
+        Me.m_ConnectionString = connectionString
+        Me.m_Connection.ConnectionString = Me.m_ConnectionString
         ' Every method below shares this one command and overwrites its CommandText, so calls on
         ' one instance must not overlap.
         Me.m_Command.Connection = Me.m_Connection

@@ -21,9 +21,9 @@ Public NotInheritable Class RowCounter
     ''' <summary>
     ''' True adds to the positive count and False to the negative count. There is no overflow check.
     ''' </summary>
-    Public Sub Record(ByVal Errfile As Boolean)
+    Public Sub Record(ByVal succeeded As Boolean)
 
-        If Errfile = True Then
+        If succeeded = True Then
 
             m_CorrectCount += 1
         Else

@@ -347,8 +347,8 @@ Public NotInheritable Class TableGateway
         Next
         row.EndEdit()
 
-        Dim localstatics As Integer = 0
-        Dim where As DataRow = Me.view.Table.NewRow
+        Dim state As Integer = 0
+        Dim dbValues As DataRow = Me.view.Table.NewRow
         Dim executeSQL As String = String.Empty
         Dim innerWhere As String = String.Empty
 
@@ -390,32 +390,32 @@ Public NotInheritable Class TableGateway
             Return CheckResult.NoData
         End Try
 
-        ' localstatics is 0 when every writable column still equals the loaded value. It is 1 when
+        ' state is 0 when every writable column still equals the loaded value. It is 1 when
         ' another writer changed a value, 2 when the row is gone from the database, and 3 when a
         ' column could not be read.
         If reader.Read Then
             Try
                 For Each ci As ColumnInfo In Me.columnInfos
                     If ci.IsKey = False AndAlso ci.IsWritable = True Then
-                        where.Item(ci.ColumnName) = reader.Item(ci.ColumnName)
+                        dbValues.Item(ci.ColumnName) = reader.Item(ci.ColumnName)
                         ' The loaded value and the value from the reader must have the same CLR
                         ' type, or the row counts as Modified even when the numbers are equal.
                         If Not newrow.Item(ci.ColumnName).Equals(reader.Item(ci.ColumnName)) Then
-                            localstatics = 1
+                            state = 1
                         End If
                     End If
                 Next
             Catch
-                localstatics = 3
+                state = 3
             End Try
         Else
-            localstatics = 2
+            state = 2
         End If
 
         reader.Close()
         connection.Close()
 
-        Select Case localstatics
+        Select Case state
             Case 0
                 Return CheckResult.NoModify
             Case 1
@@ -428,7 +428,7 @@ Public NotInheritable Class TableGateway
     End Function
 
     ''' <summary> データセットに新規のデータを追加する </summary>
-    Public Function AddRow(ByVal datafield() As String, ByVal datas() As Object, ByVal IsUdateWhenAdd As Boolean) As Boolean
+    Public Function AddRow(ByVal datafield() As String, ByVal datas() As Object, ByVal IsUpdateWhenAdd As Boolean) As Boolean
         ' Mismatched lengths throw instead of returning False. Columns that are not named get
         ' their defaults.
         If datafield.Length <> datas.Length Then
@@ -444,7 +444,7 @@ Public NotInheritable Class TableGateway
             ndr.EndEdit()
             ' A duplicate key makes Add throw, which is reported as False.
             Me.view.Table.Rows.Add(ndr)
-            If IsUdateWhenAdd = True Then
+            If IsUpdateWhenAdd = True Then
                 ' SaveAdded writes every added row in the table, not only this one.
                 Return SaveAdded()
             End If

@@ -7,7 +7,7 @@ Public NotInheritable Class ConnectionTestForm
     Private dbKind As DatabaseKind
 
     ''' <summary>DB接続</summary>
-    Private dataAccessor As System.Data.Common.DbConnection
+    Private connection As System.Data.Common.DbConnection
 
     ''' <summary>DB接続文字列作成用クラス</summary>
     Private dbConnectionBuilder As System.Data.Common.DbConnectionStringBuilder
@@ -21,25 +21,25 @@ Public NotInheritable Class ConnectionTestForm
 
     ''' <summary>コンストラクタ</summary>
     ''' <paramref name="kind">画面で設定するデータベース種別</paramref>
-    ''' <paramref name="withTitle">画面タイトル</paramref>
+    ''' <paramref name="title">画面タイトル</paramref>
     ''' <paramref name="connectionText">現状の接続文字列</paramref>
-    ''' <paramref name="connectionStringText">補助メッセージ</paramref>
+    ''' <paramref name="hintText">補助メッセージ</paramref>
     ''' <paramref name="isCheckConnect">OK時に接続チェックを実施するか</paramref>
-    Public Sub New(ByVal kind As DatabaseKind, ByVal withTitle As String, ByVal connectionText As String, ByVal connectionStringText As String, ByVal isCheckConnect As Boolean)
+    Public Sub New(ByVal kind As DatabaseKind, ByVal title As String, ByVal connectionText As String, ByVal hintText As String, ByVal isCheckConnect As Boolean)
         Me.InitializeComponent()
 
         Me.dbKind = kind
 
         ' An empty title keeps the designer caption.
-        If withTitle <> String.Empty Then
-            Me.Text = withTitle
+        If title <> String.Empty Then
+            Me.Text = title
         End If
 
         '接続文字列
         Me.textBoxConnection.Text = connectionText
 
         '補助メッセージ
-        Me.connectionLabel.Text = connectionStringText
+        Me.connectionLabel.Text = hintText
         ' labelHint only heads the hint text, so it is hidden when no hint is given.
         If Me.connectionLabel.Text = String.Empty Then
             Me.labelHint.Visible = False
@@ -50,7 +50,7 @@ Public NotInheritable Class ConnectionTestForm
 
         ' One connection and one builder of the given kind are kept for the dialog's lifetime and
         ' reused by every test.
-        Me.dataAccessor = ConnectionFactory.CreateConnection(kind)
+        Me.connection = ConnectionFactory.CreateConnection(kind)
         Me.dbConnectionBuilder = ConnectionFactory.CreateConnectionStringBuilder(kind)
 
     End Sub
@@ -140,15 +140,15 @@ Public NotInheritable Class ConnectionTestForm
         ' cursor.
         Cursor.Current = Cursors.WaitCursor
         Try
-            Me.dataAccessor.ConnectionString = connectionStringText
-            Me.dataAccessor.Open()
+            Me.connection.ConnectionString = connectionStringText
+            Me.connection.Open()
         Catch
             ' The Finally block runs on both paths, so an opened connection is closed again before
             ' returning.
             Return False
         Finally
-            If Me.dataAccessor.State = ConnectionState.Open Then
-                Me.dataAccessor.Close()
+            If Me.connection.State = ConnectionState.Open Then
+                Me.connection.Close()
             End If
             Cursor.Current = Cursors.Default
         End Try

@@ -77,7 +77,7 @@ Public NotInheritable Class MainForm
         ' catalog replaced by dba_system. The result is kept in the settings and saved on close.
         If AppState.Settings.SqlSysDatabaseConnectionString = String.Empty AndAlso _
           AppState.Settings.SqlYubinDatabaseConnectionString <> String.Empty Then
-          AppState.Settings.SqlSysDatabaseConnectionString = AddSysconnectionString(AppState.Settings.SqlYubinDatabaseConnectionString, "dba_system")
+          AppState.Settings.SqlSysDatabaseConnectionString = ReplaceCatalog(AppState.Settings.SqlYubinDatabaseConnectionString, "dba_system")
         End If
         Dim provider As DatabaseProvider
         provider = ConnectionFactory.CreateProvider(AppState.Settings.SqlSysDatabaseConnectionString, AppState.Settings.SqlYubinDatabaseConnectionString)
@@ -297,13 +297,13 @@ Public NotInheritable Class MainForm
       Return False
     End If
 
-    Dim createdOk As Boolean
-    createdOk = False
-    ' createdOk means the target already exists or is reachable. It triggers the overwrite
+    Dim databaseExists As Boolean
+    databaseExists = False
+    ' databaseExists means the target already exists or is reachable. It triggers the overwrite
     ' warning, because re-creating erases the old data.
     Select Case AppState.Settings.DatabaseType
       Case AwDatabaseType.SQLite
-        createdOk = File.Exists(AppState.SQLitePath)
+        databaseExists = File.Exists(AppState.SQLitePath)
       Case AwDatabaseType.SqlServer
         ' For SQL Server, both connection dialogs must be confirmed first. Cancelling either ends
         ' here before anything is created.
@@ -315,11 +315,11 @@ Public NotInheritable Class MainForm
         End If
         Dim provider As DatabaseProvider
         provider = ConnectionFactory.CreateProvider(AppState.Settings.SqlSysDatabaseConnectionString, AppState.Settings.SqlYubinDatabaseConnectionString)
-        createdOk = provider.CanConnect
+        databaseExists = provider.CanConnect
       Case AwDatabaseType.SqlServerCompact
-        createdOk = File.Exists(AppState.SqlCompactPath)
+        databaseExists = File.Exists(AppState.SqlCompactPath)
       Case AwDatabaseType.JetDatabase
-        createdOk = File.Exists(AppState.JetPath)
+        databaseExists = File.Exists(AppState.JetPath)
     End Select
 
     'Do you create new database?
@@ -329,7 +329,7 @@ Public NotInheritable Class MainForm
       Return False
     End If
 
-    If createdOk Then
+    If databaseExists Then
       message = "既にデータベースが存在します。再作成しますか？" & ControlChars.Lf _
           & "再作成すると過去のデータは消去されます。"
       result = MessageBox.Show(message, "FenmeRa", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
@@ -422,24 +422,24 @@ Public NotInheritable Class MainForm
   ''' </summary>
   Private Function SetupDatabaseSysConnectionString() As Boolean
     Dim databaseSettingsForm As ConnectionTestForm
-    Dim dbtype As String
-    Dim directory As String
+    Dim title As String
+    Dim hint As String
     Dim connectionString As String
     Dim result As DialogResult
 
-    dbtype = "システムデータベース "
+    title = "システムデータベース "
     connectionString = AppState.Settings.SqlSysDatabaseConnectionString
-    directory = "dbo"
+    hint = "dbo"
     ' With no stored string, a default is derived from the postal-code string with catalog
     ' dba_system. With neither string set, the hint text is passed in its place.
     If connectionString = String.Empty Then
       If AppState.Settings.SqlYubinDatabaseConnectionString <> String.Empty Then
-        connectionString = AddSysconnectionString(AppState.Settings.SqlYubinDatabaseConnectionString, "dba_system")
+        connectionString = ReplaceCatalog(AppState.Settings.SqlYubinDatabaseConnectionString, "dba_system")
       Else
-        connectionString = directory
+        connectionString = hint
       End If
     End If
-    databaseSettingsForm = New ConnectionTestForm(DatabaseKind.SqlServer, dbtype, connectionString, directory, True)
+    databaseSettingsForm = New ConnectionTestForm(DatabaseKind.SqlServer, title, connectionString, hint, True)
     result = databaseSettingsForm.ShowDialog()
 
     If result = DialogResult.OK Then
@@ -457,25 +457,25 @@ Public NotInheritable Class MainForm
   ''' </summary>
   Private Function SetupYubinDatabaseSettings() As Boolean
     Dim databaseSettingsForm As ConnectionTestForm
-    Dim dbtype As String
-    Dim directory As String
+    Dim title As String
+    Dim hint As String
     Dim connectionString As String
     Dim result As DialogResult
 
 
-    dbtype = "郵便番号データベース "
+    title = "郵便番号データベース "
     connectionString = AppState.Settings.SqlYubinDatabaseConnectionString
-    directory = "サーバー名 -> データベース名 -> dbo"
+    hint = "サーバー名 -> データベース名 -> dbo"
     If connectionString = String.Empty Then
       ' Mirror of the system case: the default is derived from the system string with catalog
       ' Local_Zipcode.
       If AppState.Settings.SqlSysDatabaseConnectionString <> String.Empty Then
-        connectionString = AddSysconnectionString(AppState.Settings.SqlSysDatabaseConnectionString, "Local_Zipcode")
+        connectionString = ReplaceCatalog(AppState.Settings.SqlSysDatabaseConnectionString, "Local_Zipcode")
       Else
-        connectionString = directory
+        connectionString = hint
       End If
     End If
-    databaseSettingsForm = New ConnectionTestForm(DatabaseKind.SqlServer, dbtype, connectionString, directory, False)
+    databaseSettingsForm = New ConnectionTestForm(DatabaseKind.SqlServer, title, connectionString, hint, False)
     result = databaseSettingsForm.ShowDialog()
 
     If result = DialogResult.OK Then
@@ -493,7 +493,7 @@ Public NotInheritable Class MainForm
   ''' catalogName. For example, "Data Source=srv; Initial Catalog=Zip" with "dba_system" gives "Data
   ''' Source=srv;Initial Catalog=dba_system".
   ''' </summary>
-  Private Function AddSysconnectionString(ByVal connectionString As String, ByVal catalogName As String) As String
+  Private Function ReplaceCatalog(ByVal connectionString As String, ByVal catalogName As String) As String
     Dim connectionStringSplit() As String
     Dim result As String
 
@@ -574,9 +574,9 @@ Public NotInheritable Class MainForm
   Private Sub EnableControlBox(ByVal enabled As Boolean)
 
     'Enable or disable controls
-    Dim dialogBoxes As Control
-    For Each dialogBoxes In Me.Controls
-      dialogBoxes.Enabled = enabled
+    Dim control As Control
+    For Each control In Me.Controls
+      control.Enabled = enabled
     Next
     'The status bar stays enabled.
     statusBar.Enabled = True

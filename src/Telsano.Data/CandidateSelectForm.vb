@@ -35,14 +35,14 @@ Public NotInheritable Class CandidateSelectForm
         Me.Text = "検索結果（" & candidates.Length.ToString & "件）"
 
         For i As Integer = 0 To candidates.Length - 1
-            Dim postalCodeStr As String = String.Empty
+            Dim noteStr As String = String.Empty
             ' The note is shown only when it is not empty, wrapped between a full-width bracket
             ' and a resource string.
             If candidates(i).Note <> String.Empty Then
-                postalCodeStr = "﹝" + candidates(i).Note + ResourceText.hv(174637789)
+                noteStr = "﹝" + candidates(i).Note + ResourceText.hv(174637789)
             End If
             ' Items are added in array order, so list index i is candidates(i).
-            Me.listCandidate.Items.Add(candidates(i).Line1 + candidates(i).Line2 + candidates(i).Line3 + candidates(i).Line4 + postalCodeStr)
+            Me.listCandidate.Items.Add(candidates(i).Line1 + candidates(i).Line2 + candidates(i).Line3 + candidates(i).Line4 + noteStr)
         Next
 
     End Sub

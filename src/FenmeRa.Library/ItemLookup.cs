@@ -277,9 +277,8 @@ public sealed class ItemLookup
 	/// A limit of 0 or less means no limit; a limit of 3 over 10 rows gives 3 records. Zero rows
 	/// give null.
 	/// </summary>
-	private AddressRecord[] ToRecords(DataView source, int limit)
+	private AddressRecord[] ToRecords(DataView view, int limit)
 	{
-		DataView view = source;
 		AddressRecord[] records;
 		int count = view.Count;
 		if (0 < limit && limit < view.Count)

@@ -31,8 +31,7 @@ public sealed class SqlDatabase : DatabaseHandle
 		}
 		catch
 		{
-			string message = StringTable.Get(1235705649);
-			throw new Exception(message);
+			throw new Exception(StringTable.Get(1235705649));
 		}
 	}
 

@@ -82,8 +82,7 @@ Public NotInheritable Class DatabaseSearcher
 
         dvResult = dt.DefaultView
 
-        Dim result As AddressRecord() = Me.ReadResult(dvResult, maxLimit)
-        Return result
+        Return Me.ReadResult(dvResult, maxLimit)
     End Function
 
     ''' <summary>郵便番号を検索する(前方一致)</summary>
@@ -113,8 +112,6 @@ Public NotInheritable Class DatabaseSearcher
         If keymatch = String.Empty Then
             Return Nothing
         End If
-
-        Dim result As AddressRecord()
 
         '区切りとなる文字までを前方一致キーワードにする
         For i As Integer = 0 To keymatch.Length - 1
@@ -153,8 +150,7 @@ Public NotInheritable Class DatabaseSearcher
             End If
         Next
 
-        result = Me.ReadResult(dvResult, maxLimit)
-        Return result
+        Return Me.ReadResult(dvResult, maxLimit)
     End Function
 
 #Region "合致検索"
@@ -196,8 +192,7 @@ Public NotInheritable Class DatabaseSearcher
         ' decides the final rows.
         dvResult.RowFilter = StringResources.la(-1317559023) & Me.EscapeLiteral(keymatch) & StringResources.la(-1317559272)
 
-        Dim result As AddressRecord() = Me.ReadResult(dvResult, maxLimit)
-        Return result
+        Return Me.ReadResult(dvResult, maxLimit)
     End Function
 
 #End Region
@@ -232,8 +227,7 @@ Public NotInheritable Class DatabaseSearcher
         dvResult = dt.DefaultView
         dvResult.RowFilter = StringResources.la(-1317558965) & Me.EscapeLiteral(keymatch) & StringResources.la(-1317559272)
 
-        Dim result As AddressRecord() = Me.ReadResult(dvResult, maxLimit)
-        Return result
+        Return Me.ReadResult(dvResult, maxLimit)
     End Function
 
     ''' <summary>名称で郵便番号を検索する</summary>
@@ -266,8 +260,7 @@ Public NotInheritable Class DatabaseSearcher
         dvResult = dt.DefaultView
         dvResult.RowFilter = StringResources.la(-1317559679) & Me.EscapeLiteral(keymatch) & StringResources.la(-1317559272)
 
-        Dim result As AddressRecord() = Me.ReadResult(dvResult, maxLimit)
-        Return result
+        Return Me.ReadResult(dvResult, maxLimit)
     End Function
 
     ''' <summary>入力文字列の末尾と既存文字列の重なりを除いて連結する</summary>
@@ -359,12 +352,11 @@ Public NotInheritable Class DatabaseSearcher
     End Function
 
     ''' <summary>検索結果を郵便番号の一覧にする</summary>
-    ''' <param name="view">検索結果</param>
+    ''' <param name="dv">検索結果</param>
     ''' <param name="maxLimit">検索結果取得上限</param>
     ''' <returns>郵便番号の一覧(データがない場合Nothing)</returns>
-    Private Function ReadResult(ByVal view As DataView, ByVal maxLimit As Integer) As AddressRecord()
+    Private Function ReadResult(ByVal dv As DataView, ByVal maxLimit As Integer) As AddressRecord()
         Dim count As Integer
-        Dim dv As DataView = view
         count = dv.Count
         ' With 25 rows, a limit of 10 gives 10 records, and a limit of 30 or 0 gives 25.
         If 0 < maxLimit AndAlso maxLimit < dv.Count Then

@@ -79,11 +79,9 @@ Public NotInheritable Class AccessDatabase
 
 
         Try
-            Dim DATA_BASE_VERSION As DatabaseTypeEnum = DatabaseTypeEnum.dbVersion40
-
             ' Creates an encrypted Jet 4.0 file at m_DataSource. If a file already exists there,
             ' this fails and returns False.
-            ws.CreateDatabase(m_DataSource, LanguageConstants.dbLangJapanese, DATA_BASE_VERSION Or DatabaseTypeEnum.dbEncrypt)
+            ws.CreateDatabase(m_DataSource, LanguageConstants.dbLangJapanese, DatabaseTypeEnum.dbVersion40 Or DatabaseTypeEnum.dbEncrypt)
 
         Catch
 
@@ -285,9 +283,7 @@ Public NotInheritable Class AccessDatabase
 
             ' The property starts as False and is set True after Append. On a second run the name
             ' already exists, so Append fails and the method returns False.
-            Dim t As DAO.Property = db.CreateProperty(My.Resources.DATABASE_SAVE_COLUMN, DataTypeEnum.dbBoolean, True, False)
-
-            db.Properties.Append(t)
+            db.Properties.Append(db.CreateProperty(My.Resources.DATABASE_SAVE_COLUMN, DataTypeEnum.dbBoolean, True, False))
             db.Properties(My.Resources.DATABASE_SAVE_COLUMN).Value = True
 
 
@@ -475,13 +471,11 @@ Public NotInheritable Class AccessDatabase
             streamWriter.WriteLine(My.Resources.TABLE_FIELD_BASE)
             streamWriter.WriteLine(My.Resources.TABLE_FIELD_HEADER)
 
-            ' Writes one line per field, numbered from 1 (j = i + 1). A type not listed below gets
+            ' Writes one line per field, numbered from 1. A type not listed below gets
             ' only the number and the name.
             For i As Integer = 0 To rs.Fields.Count - 1
 
-                Dim j As Integer = i + 1
-
-                Dim line As String = String.Concat(My.Resources.DOUBLE_QUOTE, j.ToString, "", _
+                Dim line As String = String.Concat(My.Resources.DOUBLE_QUOTE, (i + 1).ToString, "", _
                                                     rs.Fields(i).Name, "")
 
                 Select Case rs.Fields(i).Type
@@ -573,8 +567,8 @@ Public NotInheritable Class AccessDatabase
 
                 ' A flag is set when (attr And mask) = mask. For example, an attr holding only
                 ' dbAutoIncrField fails the system test but matches attrChk.
-                attrSet = Fix(FieldAttributeEnum.dbSystemField)
-                attrChk = Fix(FieldAttributeEnum.dbAutoIncrField)
+                attrSet = FieldAttributeEnum.dbSystemField
+                attrChk = FieldAttributeEnum.dbAutoIncrField
 
 
                 If addSystemTable Then

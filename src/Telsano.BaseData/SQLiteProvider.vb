@@ -21,7 +21,6 @@ Public NotInheritable Class SQLiteProvider
         Me.sqliteConnection = New SQLiteConnection()
         Me.connectionString = connectionText
         Dim pattern As String
-        Dim message As String
         ' Any failure while applying the connection string or extracting the path is rethrown as a
         ' plain Exception with a fixed message. The original exception is not attached.
         Try
@@ -33,8 +32,7 @@ Public NotInheritable Class SQLiteProvider
             ' Single quotes around the path are stripped so it can be passed to the File methods.
             Me.databasePath = Me.databasePath.Trim("'"c)
         Catch ex As Exception
-            message = StringResources.la(-1317556916)
-            Throw New Exception(message)
+            Throw New Exception(StringResources.la(-1317556916))
         End Try
     End Sub
 

@@ -281,8 +281,7 @@ Public NotInheritable Class TableGateway
     ''' <summary> 指定した主キーに一致するレコードの状態を返す(複数主キー対応) </summary>
     Public Function GetRowState(ByVal pkeys() As Object) As RowStatus
         If pkeys.Length <> Me.keyColumns.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
 
         Dim row As DataRow = Me.table.Rows.Find(pkeys)
@@ -304,8 +303,7 @@ Public NotInheritable Class TableGateway
     ''' <summary> データベースに指定した主キーのデータが存在するか確認する(データセット状態とデータベース状態の同期も行う) </summary>
     Public Function CheckConflict(ByVal pkeys() As Object) As CheckResult
         If pkeys.Length <> Me.keyColumns.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
 
         Dim row As DataRow = Me.table.Rows.Find(pkeys)
@@ -432,8 +430,7 @@ Public NotInheritable Class TableGateway
         ' Mismatched lengths throw instead of returning False. Columns that are not named get
         ' their defaults.
         If datafield.Length <> datas.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
 
         Try
@@ -461,8 +458,7 @@ Public NotInheritable Class TableGateway
     ''' <summary> 指定した主キーに一致するデータをデータセットから削除する(複数主キー対応) </summary>
     Public Function DeleteRow(ByVal pkeys() As Object, ByVal IsUpdate As Boolean) As DeleteResult
         If pkeys.Length <> Me.keyColumns.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
 
         Dim row As DataRow = Me.table.Rows.Find(pkeys)
@@ -478,8 +474,7 @@ Public NotInheritable Class TableGateway
                 If IsUpdate = True Then
                     ' SaveDeleted writes every deleted row in the table, not only this one. A
                     ' failed write is reported as RowNotFound.
-                    Dim u As Boolean = Me.SaveDeleted
-                    If u = True Then Return DeleteResult.Success
+                    If Me.SaveDeleted() Then Return DeleteResult.Success
                     Return DeleteResult.RowNotFound
                 End If
                 Return DeleteResult.Success
@@ -512,8 +507,7 @@ Public NotInheritable Class TableGateway
     Public Function SaveRow(ByVal pkeys() As Object) As SaveResult
 
         If pkeys.Length <> Me.keyColumns.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
 
         Dim row As DataRow = Me.table.Rows.Find(pkeys)
@@ -524,8 +518,7 @@ Public NotInheritable Class TableGateway
         Select Case CheckConflict(pkeys)
             Case CheckResult.NoModify
                 ' SaveModified writes every modified row in the table, not only this one.
-                Dim u As Boolean = Me.SaveModified()
-                If u = True Then Return SaveResult.Success
+                If Me.SaveModified() Then Return SaveResult.Success
                 Return SaveResult.NoData
             Case CheckResult.Modified
                 'データベース側で変更されている
@@ -545,8 +538,7 @@ Public NotInheritable Class TableGateway
     ''' <summary> 指定した主キーのレコードをデータベースから読み直す。データベースに存在しなければ新規データとして扱う</summary>
     Public Function ReloadRow(ByVal pkeys() As Object) As ReloadResult
         If pkeys.Length <> Me.keyColumns.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
 
         Dim row As DataRow = Me.table.Rows.Find(pkeys)
@@ -644,8 +636,7 @@ Public NotInheritable Class TableGateway
     ''' <summary> データセットに登録されたデータのレコード番号を返す(複数主キー対応) </summary>
     Public Function FindRowIndex(ByVal pkeys() As Object) As Integer
         If pkeys.Length <> Me.keyColumns.Length Then
-            Dim msg As String = StringResources.la(-1317557065)
-            Throw New Exception(msg)
+            Throw New Exception(StringResources.la(-1317557065))
         End If
         Dim record As Integer = -1
 
@@ -684,8 +675,7 @@ Public NotInheritable Class TableGateway
     ''' <summary> SQL文からフィールド情報を取得 </summary>
     Private Function CBGetSchema() As Boolean
         'スキーマテーブル作成
-        Dim executeSQL As String = StringResources.la(-1317557224) + Me.tableName
-        checkCommand.CommandText = executeSQL
+        checkCommand.CommandText = StringResources.la(-1317557224) + Me.tableName
         Me.schemaAdapter.SelectCommand = Me.checkCommand
         Dim st As DataTable
         Dim rc As Integer

@@ -18,7 +18,6 @@ Public NotInheritable Class SQLiteDatabase
 #Region "コンストラクタ"
     Public Sub New(ByVal filePath As String)
         Dim pattern As String
-        Dim replacedConnectionString As String
 
         Me.m_connectionString = filePath
 
@@ -33,10 +32,9 @@ Public NotInheritable Class SQLiteDatabase
             Me.m_dbFilePath = Regex.Match(Me.m_connectionString, pattern).Groups(1).Value
 
             ' Only single quotes at either end are removed.
-            Me.m_dbFilePath = Me.m_dbFilePath.Trim(CChar("'"))
+            Me.m_dbFilePath = Me.m_dbFilePath.Trim("'"c)
         Catch
-            replacedConnectionString = "DBファイルパスの取得に失敗しました"
-            Throw New Exception(replacedConnectionString)
+            Throw New Exception("DBファイルパスの取得に失敗しました")
         End Try
     End Sub
 #End Region

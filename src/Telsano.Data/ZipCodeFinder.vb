@@ -218,9 +218,7 @@ Public NotInheritable Class CandidateLookup
         Dim table As DataView = dataSet.DefaultView
 
         ' A limit of 0 means no limit.
-        Dim results As CandidateRecord() = Me.GetCandidateRecords(table, limit)
-
-        Return results
+        Return Me.GetCandidateRecords(table, limit)
 
     End Function
 #End Region
@@ -293,9 +291,7 @@ Public NotInheritable Class CandidateLookup
             End If
         Next
 
-        Dim results As CandidateRecord() = Me.GetCandidateRecords(table, limit)
-
-        Return results
+        Return Me.GetCandidateRecords(table, limit)
     End Function
 #End Region
 
@@ -343,8 +339,7 @@ Public NotInheritable Class CandidateLookup
         table = dataSet.DefaultView
         table.RowFilter = ResourceText.hv(174639027) + tempTerm.Replace("'", "''") + ResourceText.hv(174638250)
 
-        Dim results As CandidateRecord() = Me.GetCandidateRecords(table, limit)
-        Return results
+        Return Me.GetCandidateRecords(table, limit)
     End Function
 
     ''' <summary>
@@ -382,8 +377,7 @@ Public NotInheritable Class CandidateLookup
         table = dataSet.DefaultView
         table.RowFilter = ResourceText.hv(174639101) + tempTerm.Replace("'", "''") + ResourceText.hv(174638250)
 
-        Dim results As CandidateRecord() = Me.GetCandidateRecords(table, limit)
-        Return results
+        Return Me.GetCandidateRecords(table, limit)
     End Function
 
     ''' <summary>
@@ -421,8 +415,7 @@ Public NotInheritable Class CandidateLookup
         table = dataSet.DefaultView
         table.RowFilter = ResourceText.hv(174638851) + tempTerm.Replace("'", "''") + ResourceText.hv(174638250)
 
-        Dim results As CandidateRecord() = Me.GetCandidateRecords(table, limit)
-        Return results
+        Return Me.GetCandidateRecords(table, limit)
     End Function
 
 #End Region

@@ -9,12 +9,12 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' DatabaseBaseオブジェクトを生成する
     ''' </summary>
-    Public Shared Function CreateDatabase(ByVal databaseType As AwDatabaseType, ByVal filePath As String) As DatabaseBase
+    Public Shared Function CreateDatabase(ByVal databaseType As AwDatabaseType, ByVal connectionString As String) As DatabaseBase
         ' Only SQLite is supported; the other listed types throw. A value outside the enum matches
         ' no Case, and the function then returns Nothing.
         Select Case databaseType
             Case AwDatabaseType.SQLite
-                Return New SQLiteDatabase(filePath)
+                Return New SQLiteDatabase(connectionString)
 
             Case AwDatabaseType.SqlServer
                 Throw New Exception("未対応")
@@ -31,7 +31,7 @@ Public NotInheritable Class DbFactory
     ''' <summary>
     ''' DatabaseBaseオブジェクトを生成する
     ''' </summary>
-    Public Shared Function CreateDatabase(ByVal databaseDll As String, ByVal filePath As String) As DatabaseBase
+    Public Shared Function CreateDatabase(ByVal databaseDll As String, ByVal connectionString As String) As DatabaseBase
         ' This overload always throws, whatever the arguments.
         Throw New Exception("未対応")
     End Function

@@ -16,10 +16,10 @@ Public NotInheritable Class SQLiteDatabase
 #End Region
 
 #Region "コンストラクタ"
-    Public Sub New(ByVal filePath As String)
+    Public Sub New(ByVal connectionString As String)
         Dim pattern As String
 
-        Me.m_connectionString = filePath
+        Me.m_connectionString = connectionString
 
         ' Any failure in this block is rethrown as a generic exception with a fixed message; the
         ' original exception is not kept.

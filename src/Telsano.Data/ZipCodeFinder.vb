@@ -6,7 +6,7 @@ Public NotInheritable Class CandidateRecord
 
     Private m_code As String = String.Empty
     Private m_category As String = String.Empty
-    Private m_reference As String = String.Empty
+    Private m_number As String = String.Empty
     Private m_line1 As String = String.Empty
     Private m_line2 As String = String.Empty
     Private m_line3 As String = String.Empty
@@ -36,12 +36,12 @@ Public NotInheritable Class CandidateRecord
         End Set
     End Property
 
-    Public Property Reference() As String
+    Public Property Number() As String
         Get
-            Return m_reference
+            Return m_number
         End Get
         Set(ByVal Value As String)
-            m_reference = Value
+            m_number = Value
         End Set
     End Property
 
@@ -546,8 +546,8 @@ Public NotInheritable Class CandidateLookup
             results(i).Category = table.Item(i)(ResourceText.hv(174638727)).ToString.Trim
             ' For example, "1234567" becomes "123-4567" and "123" becomes "123-". A value shorter
             ' than 3 characters is kept as it is, since Insert needs 3.
-            Dim reference As String = table.Item(i)(ResourceText.hv(174638729)).ToString.Trim
-            results(i).Reference = If(reference.Length < 3, reference, reference.Insert(3, "-"))
+            Dim number As String = table.Item(i)(ResourceText.hv(174638729)).ToString.Trim
+            results(i).Number = If(number.Length < 3, number, number.Insert(3, "-"))
             results(i).Line1 = table.Item(i)(ResourceText.hv(174638747)).ToString.Trim
             results(i).Line2 = table.Item(i)(ResourceText.hv(174638827)).ToString.Trim
             results(i).Line3 = table.Item(i)(ResourceText.hv(174638843)).ToString.Trim

@@ -264,7 +264,7 @@ public sealed class DatabaseImporter
 			StringTable.Get(1235699894),
 			StringTable.Get(1235699877)
 		};
-		object[] values = new object[13];
+		object[] values = new object[columns.Length];
 		char[] brackets = new char[] { '(', '（' };
 		string townKana = string.Empty;
 		string town = string.Empty;
@@ -468,7 +468,7 @@ public sealed class DatabaseImporter
 			StringTable.Get(1235699894),
 			StringTable.Get(1235699877)
 		};
-		object[] values = new object[13];
+		object[] values = new object[columns.Length];
 		int recordCount = 0;
 		int batchCount = 0;
 		RowCounter results = new RowCounter();

@@ -292,7 +292,7 @@ Public NotInheritable Class DatabaseSearcher
     End Function
 
     ''' <summary>データベース名を取得する</summary>
-    Public Function GetDescription() As String
+    Public Function GetDatabaseName() As String
         ' A DbAccess that could not be built leaves no database name.
         If Me._dbAccess Is Nothing Then Return String.Empty
         Return Me._dbAccess.GetDatabaseName()

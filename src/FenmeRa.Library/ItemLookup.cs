@@ -15,10 +15,10 @@ public sealed class ItemLookup
 	private string accessError = String.Empty;
 	private bool ready = true;
 
-	public ItemLookup(DatabaseKind databaseKind, string settings)
+	public ItemLookup(DatabaseKind databaseKind, string connectionString)
 	{
 		kind = databaseKind;
-		connectionString = settings;
+		this.connectionString = connectionString;
 		// A failure here is kept for GetErrorMessage; whether the object is usable is decided by
 		// CheckDatabase.
 		try
